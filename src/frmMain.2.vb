@@ -7,13 +7,6 @@ Imports ConversionStorage
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Private Const SQL_CONSTR As String = _
-        "Provider=SQLOLEDB.1;Persist Security Info=False;Integrated Security=SSPI;Initial Catalog=[database];Data Source=[server];"
-    Private Const SQLCLIENT_CONSTR As String = _
-        "Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;"
-    Private Const SQL2000_CONSTR As String = _
-        "Provider=SQLOLEDB;Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;"
-
     Public Sub Convert()
         Dim dataConn As System.Data.OleDb.OleDbConnection
         Dim destConn As System.Data.OleDb.OleDbConnection

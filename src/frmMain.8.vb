@@ -6,10 +6,100 @@ Imports System.Data.OleDb
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Private Const SQLCLIENT_CONSTR As String = "Data Source=[server];Initial Catalog=[database];Integrated Security=SSPI;"
-
+    ''' <summary>
+    ''' Adds one Titles row for each legacy title, numbered as ConvertSecondOwnerAndSeller numbers
+    ''' it, with its owner and seller names from the legacy contacts; then one Liens row for each
+    ''' legacy lien, linked to its title.
+    ''' </summary>
     Sub ConvertTitles_Liens(ByVal conSrc As OleDbConnection, ByVal conDest As SqlConnection)
 
+        Dim cmdGetData As New OleDbCommand
+        Dim cmdExecute As New SqlCommand
+        Dim rdData As OleDbDataReader
+        Dim titleIDs As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
+        Dim sql As String
+
+        cmdGetData.Connection = conSrc
+        cmdExecute.Connection = conDest
+
+        UpdateStatus("Loading dbo_Title...", True)
+
+        sql = "SELECT tbl_Titles.TitleNumber, Buyers.Name AS BuyerName, Sellers.Name AS SellerName FROM tbl_Titles LEFT JOIN tbl_Contacts Buyers ON tbl_Titles.BuyerID = Buyers.ContactID LEFT JOIN tbl_Contacts Sellers ON tbl_Titles.SellerID = Sellers.ContactID ORDER BY tbl_Titles.TitleNumber"
+        cmdGetData.CommandText = sql
+        rdData = cmdGetData.ExecuteReader()
+
+        Do While rdData.Read()
+            Dim strSourceNumber As String = String.Empty
+            Dim strTitleNumber As String = String.Empty
+            Dim strOwner As String = String.Empty
+            Dim strSeller As String = String.Empty
+
+            If Not IsDBNull(rdData.Item("TitleNumber")) Then
+                strSourceNumber = Trim(rdData.Item("TitleNumber"))
+                strTitleNumber = Microsoft.VisualBasic.Left(strSourceNumber, 3) & strSourceNumber.Substring(3, strSourceNumber.Length - 3).PadLeft(7, "0")
+            End If
+
+            If Not IsDBNull(rdData.Item("BuyerName")) Then
+                strOwner = Trim(rdData.Item("BuyerName"))
+                If strOwner.Length > 40 Then
+                    WriteLogEntry(strTitleNumber & "> truncating owner name " & strOwner)
+                    strOwner = strOwner.Substring(0, 40)
+                End If
+            End If
+
+            If Not IsDBNull(rdData.Item("SellerName")) Then
+                strSeller = Trim(rdData.Item("SellerName"))
+                If strSeller.Length > 40 Then
+                    WriteLogEntry(strTitleNumber & "> truncating seller name " & strSeller)
+                    strSeller = strSeller.Substring(0, 40)
+                End If
+            End If
+
+            UpdateStatus("Converting title " & strTitleNumber, False)
+            sql = "INSERT INTO Titles (Number, OwnerName, SellerName) VALUES (@Number, @OwnerName, @SellerName)"
+            cmdExecute.CommandText = sql
+            cmdExecute.Parameters.Clear()
+            cmdExecute.Parameters.AddWithValue("@Number", strTitleNumber)
+            cmdExecute.Parameters.AddWithValue("@OwnerName", strOwner)
+            cmdExecute.Parameters.AddWithValue("@SellerName", strSeller)
+            cmdExecute.ExecuteNonQuery()
+
+            cmdExecute.CommandText = "SELECT IDENT_CURRENT('Titles')"
+            cmdExecute.Parameters.Clear()
+            titleIDs(strSourceNumber) = CInt(Val(cmdExecute.ExecuteScalar() & ""))
+            Application.DoEvents()
+        Loop
+        rdData.Close()
+
+        UpdateStatus("Loading dbo_Lien...", True)
+
+        sql = "SELECT tbl_Liens.LienID, tbl_Liens.TitleNumber, Lienholders.Name AS LienholderName, tbl_Liens.LienDate, tbl_Liens.ReleaseDate FROM tbl_Liens LEFT JOIN tbl_Contacts Lienholders ON tbl_Liens.LienholderID = Lienholders.ContactID ORDER BY tbl_Liens.LienID"
+        cmdGetData.CommandText = sql
+        rdData = cmdGetData.ExecuteReader()
+
+        Do While rdData.Read()
+            Dim strLienID As String = rdData.Item("LienID") & ""
+            Dim strTitleNumber As String = Trim(rdData.Item("TitleNumber") & "")
+
+            If Not titleIDs.ContainsKey(strTitleNumber) Then
+                WriteLogEntry(strLienID & "> no title " & strTitleNumber & " found for lien")
+            Else
+                UpdateStatus("Converting lien " & strLienID & " for title " & strTitleNumber, False)
+                sql = "INSERT INTO Liens (TitleID, LienholderName, LienDate, ReleaseDate) VALUES (@TitleID, @LienholderName, @LienDate, @ReleaseDate)"
+                cmdExecute.CommandText = sql
+                cmdExecute.Parameters.Clear()
+                cmdExecute.Parameters.AddWithValue("@TitleID", titleIDs(strTitleNumber))
+                cmdExecute.Parameters.AddWithValue("@LienholderName", Trim(rdData.Item("LienholderName") & ""))
+                cmdExecute.Parameters.AddWithValue("@LienDate", rdData.Item("LienDate"))
+                cmdExecute.Parameters.AddWithValue("@ReleaseDate", rdData.Item("ReleaseDate"))
+                cmdExecute.ExecuteNonQuery()
+            End If
+            Application.DoEvents()
+        Loop
+
+        rdData.Close()
+        cmdExecute.Dispose()
+        cmdGetData.Dispose()
     End Sub
 
 
@@ -314,6 +404,44 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
+    ''' Writes ConversionStats.txt into the log folder: the date and time and the row counts of the
+    ''' destination tables that the conversion writes, then says where it was written.
+    ''' </summary>
+    Sub DoConversionReport(ByVal conDest As SqlConnection, ByVal logFolder As String)
+        Dim cmdDest As New SqlCommand
+        Dim rdDest As SqlDataReader
+        Dim strReport As String
+
+        If Not logFolder.EndsWith("\") Then logFolder &= "\"
+        strReport = logFolder & "ConversionStats.txt"
+        mReportFile = New IO.FileStream(strReport, IO.FileMode.Create)
+        mReportWriter = New IO.StreamWriter(mReportFile)
+        mReportWriter.WriteLine("Conversion Stats [" & Now.ToShortDateString & " " & Now.ToLongTimeString & "]")
+
+        cmdDest.Connection = conDest
+        cmdDest.CommandText = "SELECT DeptName, COUNT(DocID) AS Docs FROM Departments LEFT JOIN Documents ON Documents.DepartmentID = Departments.DeptID GROUP BY DeptName ORDER BY DeptName"
+        rdDest = cmdDest.ExecuteReader()
+        While rdDest.Read()
+            mReportWriter.WriteLine("Documents (" & rdDest("DeptName") & "): " & rdDest("Docs"))
+        End While
+        rdDest.Close()
+
+        ' ConversionKey exists only once a conversion has created it.
+        For Each strTable As String In {"Parties", "Instruments", "Receipts", "MarriageLicenses", "MarriageParties", "Titles", "Liens", "ConversionKey"}
+            Dim intCount As Integer = 0
+            If strTable <> "ConversionKey" OrElse HasKeyTable(conDest) Then
+                cmdDest.CommandText = "SELECT COUNT(*) FROM " & strTable
+                intCount = CInt(cmdDest.ExecuteScalar())
+            End If
+            mReportWriter.WriteLine(strTable & ": " & intCount)
+        Next
+
+        mReportWriter.Close()
+        cmdDest.Dispose()
+        MessageBox.Show("Conversion stats written to " & strReport, "Conversion Stats")
+    End Sub
+
+    ''' <summary>
     ''' Adds one PartyAddresses row per legacy grantee record, attached to the party found by
     ''' document and GRec.
     ''' </summary>
@@ -529,5 +657,147 @@ Partial Public Class frmMain
 
     End Sub
 
+    ''' <summary>
+    ''' Copies the map images of converted documents from the Image Location into the image store,
+    ''' a folder for each DocID, in DocumentID order from "Start with Doc #" on. An image already
+    ''' in the store is left as it is, and a document with no image is logged.
+    ''' </summary>
+    Sub ConvertImagesZalberix(ByVal conSrc As OleDbConnection, ByVal conDest As SqlConnection)
+        Dim cmdExecute As New SqlCommand
+        Dim dapDocs As New SqlDataAdapter
+        Dim tblDocs As New DataTable
+        Dim images As Dictionary(Of String, List(Of String)) = GetSourceImages()
+        Dim strImageDir As String = GetImageStore(conDest)
+
+        cmdExecute.Connection = conDest
+        cmdExecute.CommandText = "SELECT DocID, DocumentID FROM ConversionKey"
+        If Not String.IsNullOrEmpty(txtStartDoc.Text) Then
+            cmdExecute.CommandText &= " WHERE DocumentID >= @StartDoc"
+            cmdExecute.Parameters.AddWithValue("@StartDoc", txtStartDoc.Text)
+        End If
+        cmdExecute.CommandText &= " ORDER BY DocumentID"
+        dapDocs.SelectCommand = cmdExecute
+        dapDocs.Fill(tblDocs)
+
+        For Each row As DataRow In tblDocs.Rows
+            Dim strDocNumber As String = row("DocumentID") & ""
+
+            UpdateStatus("Copying images for doc " & strDocNumber, False)
+            If images.ContainsKey(strDocNumber) Then
+                CopyImages(images(strDocNumber), strImageDir & row("DocID") & "\")
+            Else
+                WriteLogEntry(strDocNumber & "> no image found")
+            End If
+            Application.DoEvents()
+        Next
+
+        cmdExecute.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' Stores a document in the chosen department for each image in the Image Location whose name
+    ''' matches no converted document, as ConvertDocs stores one, and copies its images into the
+    ''' image store.
+    ''' </summary>
+    Sub ImportMissingMaps(ByVal conSrc As OleDbConnection, ByVal conDest As SqlConnection)
+        Dim cmdExecute As New SqlCommand
+        Dim images As Dictionary(Of String, List(Of String)) = GetSourceImages()
+        Dim strImageDir As String = GetImageStore(conDest)
+        Dim intDeptID As Integer = GetDepartmentID(conDest, cboDepartments.Text)
+
+        cmdExecute.Connection = conDest
+
+        If HasKeyTable(conDest) = False Then
+            cmdExecute.CommandText = "CREATE TABLE ConversionKey ([DocID] int, [DocumentID] varchar(50), [AttachmentID] varchar(50))"
+            cmdExecute.ExecuteNonQuery()
+            cmdExecute.CommandText = "CREATE INDEX idxID ON ConversionKey (DocID, DocumentID)"
+            cmdExecute.ExecuteNonQuery()
+        End If
+
+        For Each strDocNumber As String In images.Keys
+            cmdExecute.CommandText = "SELECT COUNT(*) FROM ConversionKey WHERE DocumentID = @DocumentID"
+            cmdExecute.Parameters.Clear()
+            cmdExecute.Parameters.AddWithValue("@DocumentID", strDocNumber)
+            If CInt(cmdExecute.ExecuteScalar()) = 0 Then
+                Dim dtCreated As Date = Now
+                Dim doc As New ConversionStorage.Domain.Document
+                Dim events As New List(Of ConversionStorage.Domain.EventLog)
+                Dim evMap As ConversionStorage.Domain.EventLog
+                Dim intDocID As Integer
+
+                UpdateStatus("Adding missing map " & strDocNumber, False)
+                doc.DocNum = strDocNumber
+                doc.DeptID = intDeptID
+                doc.CreatorID = 1
+                doc.DateCreated = dtCreated
+                doc.DateModified = dtCreated
+                doc.Pages = 1
+                ConversionStorage.DataController.Documents.StoreDocument(doc)
+
+                cmdExecute.CommandText = "SELECT IDENT_CURRENT('Documents')"
+                cmdExecute.Parameters.Clear()
+                intDocID = CInt(cmdExecute.ExecuteScalar())
+
+                cmdExecute.CommandText = "INSERT INTO ConversionKey ([DocID], [DocumentID], [AttachmentID]) VALUES (@DocID, @DocumentID, '')"
+                cmdExecute.Parameters.AddWithValue("@DocID", intDocID)
+                cmdExecute.Parameters.AddWithValue("@DocumentID", strDocNumber)
+                cmdExecute.ExecuteNonQuery()
+
+                For Each strTitle As String In {"Converted", "Created"}
+                    evMap = New ConversionStorage.Domain.EventLog
+                    evMap.Title = strTitle
+                    evMap.Details = "Document " & strDocNumber & If(strTitle = "Converted", " was converted into Document Pro.", " created.")
+                    evMap.ItemType = ConversionStorage.Enum.EventLogItemType.Document
+                    evMap.EventDateTime = dtCreated
+                    evMap.UserID = 1
+                    evMap.ItemID = intDocID
+                    evMap.WorkStation = GetMachineName()
+                    events.Add(evMap)
+                Next
+                ConversionStorage.DataController.EventLogProvider.StoreEventLogs(events)
+
+                CopyImages(images(strDocNumber), strImageDir & intDocID & "\")
+                WriteLogEntry(strDocNumber & "> missing map added")
+            End If
+            Application.DoEvents()
+        Next
+
+        cmdExecute.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' The image files directly in the Image Location, by their name less its extension.
+    ''' </summary>
+    Private Function GetSourceImages() As Dictionary(Of String, List(Of String))
+        Dim images As New Dictionary(Of String, List(Of String))(StringComparer.OrdinalIgnoreCase)
+
+        For Each strFile As String In IO.Directory.GetFiles(txtSrcImages.Text)
+            Dim strName As String = IO.Path.GetFileNameWithoutExtension(strFile)
+            If Not images.ContainsKey(strName) Then images(strName) = New List(Of String)
+            images(strName).Add(strFile)
+        Next
+        Return images
+    End Function
+
+    ''' <summary>
+    ''' The destination's image store: the folder that its resource_path option names, plus
+    ''' "\Images\".
+    ''' </summary>
+    Private Function GetImageStore(ByVal conDest As SqlConnection) As String
+        Dim cmdExecute As New SqlCommand("SELECT OptionValue FROM Options WHERE OptionKey = 'resource_path'", conDest)
+        GetImageStore = cmdExecute.ExecuteScalar & "\Images\"
+        cmdExecute.Dispose()
+    End Function
+
+    ''' <summary>
+    ''' Copies the files into the folder, skipping any that the folder already holds.
+    ''' </summary>
+    Private Sub CopyImages(ByVal files As List(Of String), ByVal strFolder As String)
+        IO.Directory.CreateDirectory(strFolder)
+        For Each strFile As String In files
+            Dim strTarget As String = strFolder & IO.Path.GetFileName(strFile)
+            If Not IO.File.Exists(strTarget) Then IO.File.Copy(strFile, strTarget)
+        Next
+    End Sub
 
 End Class

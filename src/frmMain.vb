@@ -131,4 +131,118 @@ Partial Public Class frmMain
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Writes one line to the open conversion log, log.txt in the Log File folder.
+    ''' </summary>
+    Public Sub WriteLogEntry(ByVal entry As String)
+        mLogWriter.WriteLine(entry)
+    End Sub
+
+    ''' <summary>
+    ''' Shows the text in the status line. With showNow the label is repainted at once; otherwise
+    ''' it shows at the conversion loop's next DoEvents.
+    ''' </summary>
+    Public Sub UpdateStatus(ByVal status As String, ByVal showNow As Boolean)
+        lblStatus.Text = status
+        If showNow Then lblStatus.Refresh()
+    End Sub
+
+    ''' <summary>
+    ''' Enables or disables the form's inputs and its Convert button around a run.
+    ''' </summary>
+    Public Sub SetFormState(ByVal enabled As Boolean)
+        grpSource.Enabled = enabled
+        grpDest.Enabled = enabled
+        grpAreas.Enabled = enabled
+        gbImageOptions.Enabled = enabled
+        linkSaveSettings.Enabled = enabled
+        MenuStrip1.Enabled = enabled
+        btnConvert.Enabled = enabled
+    End Sub
+
+    Private Sub frmMain_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        lblVersion.Text = "Version " & My.Application.Info.Version.ToString
+        txtSrcServer.Text = My.Settings.SourceServer
+        txtSrcData.Text = My.Settings.SourceDatabase
+        txtLog.Text = My.Settings.LogFolder
+        txtSrcImages.Text = My.Settings.ImageLocation
+        txtDestSql.Text = My.Settings.DestServer
+        txtDestDatabase.Text = My.Settings.DestDatabase
+    End Sub
+
+    Private Sub linkSaveSettings_LinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs) Handles linkSaveSettings.LinkClicked
+        My.Settings.SourceServer = txtSrcServer.Text
+        My.Settings.SourceDatabase = txtSrcData.Text
+        My.Settings.LogFolder = txtLog.Text
+        My.Settings.ImageLocation = txtSrcImages.Text
+        My.Settings.DestServer = txtDestSql.Text
+        My.Settings.DestDatabase = txtDestDatabase.Text
+        My.Settings.Save()
+    End Sub
+
+    Private Sub btnConvert_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnConvert.Click
+        Convert()
+    End Sub
+
+    Private Sub btnLog_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnLog.Click
+        If dlgFolder.ShowDialog() = DialogResult.OK Then txtLog.Text = dlgFolder.SelectedPath
+    End Sub
+
+    Private Sub btnImageBrowse_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnImageBrowse.Click
+        If dlgFolder.ShowDialog() = DialogResult.OK Then txtSrcImages.Text = dlgFolder.SelectedPath
+    End Sub
+
+    ''' <summary>
+    ''' Fills the list with the destination database's departments each time it is opened.
+    ''' </summary>
+    Private Sub cboDepartments_DropDown(ByVal sender As Object, ByVal e As EventArgs) Handles cboDepartments.DropDown
+        Dim conDest As New SqlConnection(Replace(Replace(SQLCLIENT_CONSTR, "[database]", txtDestDatabase.Text), "[server]", txtDestSql.Text))
+        Dim cmdDest As New SqlCommand("SELECT DeptName FROM Departments ORDER BY DeptName", conDest)
+        Dim rdDest As SqlDataReader
+
+        cboDepartments.Items.Clear()
+        Try
+            conDest.Open()
+            rdDest = cmdDest.ExecuteReader()
+            While rdDest.Read()
+                cboDepartments.Items.Add(rdDest("DeptName") & String.Empty)
+            End While
+            rdDest.Close()
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "Departments")
+        Finally
+            cmdDest.Dispose()
+            conDest.Close()
+            conDest.Dispose()
+        End Try
+    End Sub
+
+    Private Sub SourceToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles SourceToolStripMenuItem.Click
+        CheckConnection(New OleDbConnection(Replace(Replace(SQL_CONSTR, "[database]", txtSrcData.Text), "[server]", txtSrcServer.Text)), "source")
+    End Sub
+
+    Private Sub DestinationToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles DestinationToolStripMenuItem.Click
+        CheckConnection(New SqlConnection(Replace(Replace(SQLCLIENT_CONSTR, "[database]", txtDestDatabase.Text), "[server]", txtDestSql.Text)), "destination")
+    End Sub
+
+    ''' <summary>
+    ''' Opens the connection, says whether that worked, and closes it again. con is an
+    ''' OleDbConnection or a SqlConnection.
+    ''' </summary>
+    Private Sub CheckConnection(ByVal con As Object, ByVal name As String)
+        Try
+            con.Open()
+            MessageBox.Show("The " & name & " connection succeeded.", "Connection Check")
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "Connection Check")
+        Finally
+            con.Close()
+            con.Dispose()
+        End Try
+    End Sub
+
+    Private Sub ConversionStatsToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ConversionStatsToolStripMenuItem.Click
+        CreateConversionReport()
+    End Sub
+
 End Class

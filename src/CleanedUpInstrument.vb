@@ -1,0 +1,4 @@
+Public Class CleanedUpInstrument
+    Public Property InstName As String
+    Public Property InstCode As String
+End Class

@@ -1,0 +1,2 @@
+Public Class CleanedUpMarriagePartyParent
+End Class

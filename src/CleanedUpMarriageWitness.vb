@@ -1,0 +1,2 @@
+Public Class CleanedUpMarriageWitness
+End Class

@@ -1,0 +1,6 @@
+Public Enum ConvertedDataType
+    [String]
+    Numeric
+    [Date]
+    Null
+End Enum
