@@ -17,6 +17,7 @@ Public Class LegalTextCleaner
             Select Case dirtyField.FieldName
                 Case "DocNumber"
                     docNumber = dirtyField.SingleValue
+                    cleanedLegal.DocNumber = docNumber
 
                 Case "City"
                     Dim city As String

@@ -75,9 +75,9 @@ Public Class MarriageLicenseTextCleaner
                     If Not dirtyField.SingleValue Is Nothing Then
                         Dim returnedDateTemp As String = dirtyField.SingleValue.ToString
                         If IsDate(returnedDateTemp) AndAlso Year(CDate(returnedDateTemp)) > 1800 Then
-                            marriageLicense.RecordedDate = CDate(returnedDateTemp)
+                            marriageLicense.ReturnedDate = CDate(returnedDateTemp)
                         Else
-                            frmMain.WriteLogEntry(level & "> Invalid recorded date " & returnedDateTemp)
+                            frmMain.WriteLogEntry(level & "> Invalid returned date " & returnedDateTemp)
                             marriageLicense.ReturnedDate = Nothing
                         End If
                     End If
