@@ -6,4 +6,4 @@ set -euo pipefail
 cd "$(dirname "$0")"
 . stubs/sqlserver/start.sh
 dotnet build src/TelnoVel.vbproj -nologo -v q
-MONO_IOMAP=all xvfb-run -n "${TELNOVEL_DISPLAY:-99}" -s "-screen 0 1280x1024x24" mono src/bin/Debug/net48/TelnoVel.exe
+MONO_IOMAP=all xvfb-run -n "${TELNOVEL_DISPLAY:-99}" -s "-ac -screen 0 1280x1024x24" mono src/bin/Debug/net48/TelnoVel.exe
