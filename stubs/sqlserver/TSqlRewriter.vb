@@ -9,6 +9,7 @@
 '   IF NOT EXISTS (SELECT ...) stmt     -> the inner SELECT runs first (Condition); stmt runs only
 '                                          when it gave no row
 '   SELECT [DISTINCT] TOP n ...         -> SELECT [DISTINCT] ... LIMIT n
+'   CREATE TABLE ... varchar(n)         -> ... varchar(n) COLLATE NOCASE
 ' Square-bracket identifiers, 'alias' column names and the rest are left as SQLite takes them.
 Public Class Rewritten
     ' A query to run first; when it gives a row, Sql is not run. Nothing when there is none.
@@ -59,6 +60,10 @@ Public Module TSqlRewriter
         s = Regex.Replace(s, "(\[dbo\]|\bdbo)\.", "", RegexOptions.IgnoreCase)
         s = Regex.Replace(s, "\[?\binformation_schema\]?\.\[?tables\b\]?", TablesView, RegexOptions.IgnoreCase)
         s = Regex.Replace(s, "\[?\binformation_schema\]?\.\[?columns\b\]?", ColumnsView, RegexOptions.IgnoreCase)
+        ' Text columns of the tables the program creates compare without case, as SQL Server's do.
+        If Regex.IsMatch(s, "^\s*CREATE\s+TABLE\b", RegexOptions.IgnoreCase) Then
+            s = Regex.Replace(s, "\b(n?varchar|n?char|n?text)\b(\s*\(\s*\w+\s*\))?", "$0 COLLATE NOCASE", RegexOptions.IgnoreCase)
+        End If
         Return s
     End Function
 
