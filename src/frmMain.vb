@@ -193,9 +193,10 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Fills the list with the destination database's departments each time it is opened.
+    ''' Fills the list with the destination database's departments each time the list is entered,
+    ''' so that they are there when it opens.
     ''' </summary>
-    Private Sub cboDepartments_DropDown(ByVal sender As Object, ByVal e As EventArgs) Handles cboDepartments.DropDown
+    Private Sub cboDepartments_Enter(ByVal sender As Object, ByVal e As EventArgs) Handles cboDepartments.Enter
         Dim conDest As New SqlConnection(Replace(Replace(SQLCLIENT_CONSTR, "[database]", txtDestDatabase.Text), "[server]", txtDestSql.Text))
         Dim cmdDest As New SqlCommand("SELECT DeptName FROM Departments ORDER BY DeptName", conDest)
         Dim rdDest As SqlDataReader

@@ -66,12 +66,14 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Public Sub DepartmentListHoldsTheDestinationsDepartments()
+    Public Sub DepartmentListHoldsTheDestinationsDepartmentsBeforeItFirstOpens()
+        Dim form = MainForm()
         FillForm()
 
-        Click("cboDepartments_DropDown")
+        form.txtDestDatabase.Select()
+        form.cboDepartments.Select()
 
-        Assert.Equal({"MARRIAGE", "RECORDING", "TITLES"}, MainForm().cboDepartments.Items.Cast(Of String)())
+        Assert.Equal({"MARRIAGE", "RECORDING", "TITLES"}, form.cboDepartments.Items.Cast(Of String)())
     End Sub
 
     <Fact>
