@@ -608,6 +608,7 @@ Partial Public Class frmMain
                 dbInst.Party1 = String.Empty
                 dbInst.Party2 = String.Empty
                 DataController.Instruments.StoreInstrument(dbInst)
+                dInst = GetInstIDByCode(conDest, strItemIDValue)
                 WriteLogEntry(strDocNumber & "> Instrument not found. Added new " & _
                     "instrument using code " & strItemIDValue & " for the name and code fields.")
             End If

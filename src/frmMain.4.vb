@@ -560,6 +560,7 @@ Partial Public Class frmMain
                 theInst.Party1 = String.Empty
                 theInst.Party2 = String.Empty
                 DataController.Instruments.StoreInstrument(theInst)
+                instID = GetInstIDByCode(conDest, code)
                 WriteLogEntry(csum & "> Instrument not found. Added new instrument using code " & code & " for the name and code fields.")
             End If
 
