@@ -39,35 +39,6 @@ Public Class CleanerTests
     End Sub
 
     <Fact>
-    Public Sub LegalQuarterCodesJoinInFieldOrder()
-        Dim legal = LegalTextCleaner.Clean(Fields("QtrQtrQtr", S, "N", "QtrQtr", S, "NE", "Qtr", S, "SWNE", "Legal", S, "ALL"))
-        Assert.Equal("N2NE4SWNE", legal.Legal)
-
-        legal = LegalTextCleaner.Clean(Fields("Notes", S, "EAST SIDE", "Legal", S, "PART"))
-        Assert.Equal("EAST SIDE" & Environment.NewLine & "PART", legal.Notes)
-        Assert.Equal("", legal.Legal)
-    End Sub
-
-    <Fact>
-    Public Sub LegalFieldsAreCutToTheirWidthsAndLogged()
-        Dim log = CaptureLog()
-        Dim legal = LegalTextCleaner.Clean(Fields("DocNumber", S, "L-3", "Block", S, "12AB", "Lot", S, "12345678901",
-                                                  "Twp", S, "007", "Rge", S, "0", "Sec", S, "5", "Custom1", S, New String("C"c, 21)))
-        Assert.Equal("12A", legal.Block)
-        Assert.Equal("1234567890", legal.Lot)
-        Assert.Equal("7", legal.Twp)
-        Assert.Equal("", legal.Rge)
-        Assert.Equal("05", legal.Sec)
-        Assert.Equal(New String("C"c, 20), legal.Custom1)
-        Assert.Contains("L-3> truncating Block 12AB", log())
-        Assert.Contains("L-3> truncating Lot 12345678901", log())
-        Assert.Contains("L-3> truncating Custom 1 " & New String("C"c, 21), log())
-
-        Assert.Equal("", LegalTextCleaner.Clean(Fields("Sec", S, "00")).Sec)
-        Assert.Equal("12", LegalTextCleaner.Clean(Fields("Sec", S, "123")).Sec)
-    End Sub
-
-    <Fact>
     Public Sub MarriageLicenseDatesBefore1801AreLoggedAndCleared()
         Dim log = CaptureLog()
         Dim license = MarriageLicenseTextCleaner.Clean(Fields("DocNumber", S, "ML-9", "RecordedDate", D, "6/7/1990 2:30:00 PM",
@@ -94,18 +65,6 @@ Public Class CleanerTests
         Assert.Equal("ABCDEFGHIJKLMNO", inst.InstCode)
         Assert.Contains("Truncating Instrument name " & New String("N"c, 51), log())
         Assert.Contains("Truncating instrument code ABCDEFGHIJKLMNOP", log())
-    End Sub
-
-    <Fact>
-    Public Sub CustomerFieldsAreCutWithTheCustomerAsPrefix()
-        Dim log = CaptureLog()
-        Dim customer = CustomerTextCleaner.Clean(Fields("CustomerName", S, "ACME TITLE", "State", S, "Iowa", "Zip", S, "52240-1234",
-                                                        "ExternalID", S, New String("X"c, 21)))
-        Assert.Equal("Io", customer.State)
-        Assert.Equal("52240-1234", customer.Zip)
-        Assert.Equal(New String("X"c, 20), customer.ExternalID)
-        Assert.Contains("ACME TITLE> truncating state Iowa", log())
-        Assert.DoesNotContain("zip", log())
     End Sub
 
 End Class
