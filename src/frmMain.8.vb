@@ -715,10 +715,7 @@ Partial Public Class frmMain
         End If
 
         For Each strDocNumber As String In images.Keys
-            cmdExecute.CommandText = "SELECT COUNT(*) FROM ConversionKey WHERE DocumentID = @DocumentID"
-            cmdExecute.Parameters.Clear()
-            cmdExecute.Parameters.AddWithValue("@DocumentID", strDocNumber)
-            If CInt(cmdExecute.ExecuteScalar()) = 0 Then
+            If GetKeyId(conDest, strDocNumber) = 0 Then
                 Dim dtCreated As Date = Now
                 Dim doc As New ConversionStorage.Domain.Document
                 Dim events As New List(Of ConversionStorage.Domain.EventLog)

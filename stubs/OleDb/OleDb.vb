@@ -69,12 +69,6 @@ Namespace Global.System.Data.OleDb
             End Using
         End Function
 
-        Public Function ExecuteNonQuery() As Integer
-            Using cmd As SqlCommand = CreateSqlCommand()
-                Return cmd.ExecuteNonQuery()
-            End Using
-        End Function
-
         Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
     End Class
