@@ -71,103 +71,110 @@ Partial Public Class frmMain
         Me.Cursor = Cursors.WaitCursor
         SetFormState(False)
 
-        ' Append mode creates log.txt if it is missing and otherwise keeps earlier runs' entries
-        ' above this one.
-        mLogFile = New FileStream(logDir & "log.txt", FileMode.Append)
-        mLogWriter = New StreamWriter(mLogFile)
+        Try
+            ' Append mode creates log.txt if it is missing and otherwise keeps earlier runs' entries
+            ' above this one.
+            mLogFile = New FileStream(logDir & "log.txt", FileMode.Append)
+            mLogWriter = New StreamWriter(mLogFile)
 
-        Me.WriteLogEntry("Begin conversion [" & Now.ToShortDateString & " " & Now.ToLongTimeString & "]")
-        If chkInst.Checked Then
-            'converting instruments
-            WriteLogEntry("Converting instruments...")
-            ConvertInstruments(dataConn, sqlCLConn)
-        End If
+            Me.WriteLogEntry("Begin conversion [" & Now.ToShortDateString & " " & Now.ToLongTimeString & "]")
+            If chkInst.Checked Then
+                'converting instruments
+                WriteLogEntry("Converting instruments...")
+                ConvertInstruments(dataConn, sqlCLConn)
+            End If
 
-        If chkSubdiv.Checked Then
-            'converting subdivisions
-            WriteLogEntry("Converting subdivisions...")
-            ConvertCitiesAndSubs(sourceOdbcConn, sqlCLConn)
-        End If
+            If chkSubdiv.Checked Then
+                'converting subdivisions
+                WriteLogEntry("Converting subdivisions...")
+                ConvertCitiesAndSubs(sourceOdbcConn, sqlCLConn)
+            End If
 
-        If chkDocs.Checked Then
-            'convert docs
-            WriteLogEntry("Converting documents...")
-            ConvertDocs(dataConn, sqlCLConn)
-        End If
+            If chkDocs.Checked Then
+                'convert docs
+                WriteLogEntry("Converting documents...")
+                ConvertDocs(dataConn, sqlCLConn)
+            End If
 
-        If chkNames.Checked Then
-            'convert parties
-            WriteLogEntry("Converting parties...")
-            ConvertParties(dataConn, sqlCLConn)
-        End If
+            If chkNames.Checked Then
+                'convert parties
+                WriteLogEntry("Converting parties...")
+                ConvertParties(dataConn, sqlCLConn)
+            End If
 
-        If chkMarriageLicenses.Checked Then
-            'convert marr lic
-            WriteLogEntry("Converting marriage licenses...")
-            ConvertMarriageLicenses(dataConn, sqlCLConn)
-        End If
+            If chkMarriageLicenses.Checked Then
+                'convert marr lic
+                WriteLogEntry("Converting marriage licenses...")
+                ConvertMarriageLicenses(dataConn, sqlCLConn)
+            End If
 
-        If chkParcel.Checked Then
-            'convert title documents
-            WriteLogEntry("Converting title documents...")
-            ConvertTitleDocs(dataConn, sqlCLConn)
-        End If
+            If chkParcel.Checked Then
+                'convert title documents
+                WriteLogEntry("Converting title documents...")
+                ConvertTitleDocs(dataConn, sqlCLConn)
+            End If
 
-        If chkPartyAddress.Checked Then
-            'convert second owner and seller
-            WriteLogEntry("Converting second owner and seller...")
-            ConvertSecondOwnerAndSeller(dataConn, sqlCLConn)
-        End If
+            If chkPartyAddress.Checked Then
+                'convert second owner and seller
+                WriteLogEntry("Converting second owner and seller...")
+                ConvertSecondOwnerAndSeller(dataConn, sqlCLConn)
+            End If
 
-        If chkTitles.Checked Then
-            'convert titles
-            WriteLogEntry("Converting titles and liens...")
-            ConvertTitles_Liens(dataConn, sqlCLConn)
+            If chkTitles.Checked Then
+                'convert titles
+                WriteLogEntry("Converting titles and liens...")
+                ConvertTitles_Liens(dataConn, sqlCLConn)
 
-        End If
+            End If
 
-        If chkRelated.Checked Then
-            'convert missed liens
-            WriteLogEntry("Converting missed liens...")
-            ConvertVesselCodes(dataConn, sqlCLConn)
-        End If
+            If chkRelated.Checked Then
+                'convert missed liens
+                WriteLogEntry("Converting missed liens...")
+                ConvertVesselCodes(dataConn, sqlCLConn)
+            End If
 
-        If chkLegal.Checked Then
-            WriteLogEntry("Converting legals...")
-            ConvertLegals(sourceOdbcConn, sqlCLConn)
-        End If
+            If chkLegal.Checked Then
+                WriteLogEntry("Converting legals...")
+                ConvertLegals(sourceOdbcConn, sqlCLConn)
+            End If
 
-        If chkImages.Checked Then
-            'convert images
-            WriteLogEntry("Converting images...")
-            ConvertImagesZalberix(dataConn, sqlCLConn)
-        End If
+            If chkImages.Checked Then
+                'convert images
+                WriteLogEntry("Converting images...")
+                ConvertImagesZalberix(dataConn, sqlCLConn)
+            End If
 
-        If chkAddMissingMaps.Checked Then
-            WriteLogEntry("Adding missing maps...")
-            ImportMissingMaps(dataConn, sqlCLConn)
-        End If
+            If chkAddMissingMaps.Checked Then
+                WriteLogEntry("Adding missing maps...")
+                ImportMissingMaps(dataConn, sqlCLConn)
+            End If
 
-        Me.WriteLogEntry("End conversion [" & Now.ToShortDateString & " " & Now.ToLongTimeString & "]" _
-                         & Environment.NewLine & Environment.NewLine)
-        ' Closing the writer also closes mLogFile underneath it.
-        mLogWriter.Flush()
-        mLogWriter.Close()
+            Me.WriteLogEntry("End conversion [" & Now.ToShortDateString & " " & Now.ToLongTimeString & "]" _
+                             & Environment.NewLine & Environment.NewLine)
+            mLogWriter.Flush()
 
-        Me.UpdateStatus("Conversion complete!", True)
+            Me.UpdateStatus("Conversion complete!", True)
+        Finally
+            ' Closing the writer also closes mLogFile underneath it. A log that could not be opened
+            ' leaves no new writer, and closing an earlier run's writer again does nothing.
+            If mLogWriter IsNot Nothing Then mLogWriter.Close()
 
-        Me.Cursor = Cursors.Default
-        ' The form is re-enabled only after every selected step has finished.
-        Me.SetFormState(True)
+            Me.Cursor = Cursors.Default
+            ' The form is re-enabled after every selected step has finished, or one has failed.
+            Me.SetFormState(True)
 
-        sourceOdbcConn.Close()
-        sourceOdbcConn.Dispose()
+            sourceOdbcConn.Close()
+            sourceOdbcConn.Dispose()
 
-        destConn.Close()
-        destConn.Dispose()
+            dataConn.Close()
+            dataConn.Dispose()
 
-        sqlCLConn.Close()
-        sqlCLConn.Dispose()
+            destConn.Close()
+            destConn.Dispose()
+
+            sqlCLConn.Close()
+            sqlCLConn.Dispose()
+        End Try
 
     End Sub
 
@@ -250,7 +257,7 @@ Partial Public Class frmMain
         rsSrc = cmdSrc.ExecuteReader
 
         While rsSrc.Read ' retrieve instrument group names
-            grName = rsSrc("description")
+            grName = rsSrc("description") & String.Empty
 
             If Not String.IsNullOrEmpty(grName) Then
                 strSql = "INSERT INTO InstrumentGroups ([Name], [Description]) VALUES (@Name, @Description)"
@@ -275,8 +282,8 @@ Partial Public Class frmMain
             Dim grId As Integer
             Dim instId As Integer
 
-            description = rsSrc("description")
-            docType = rsSrc("doc_type")
+            description = rsSrc("description") & String.Empty
+            docType = rsSrc("doc_type") & String.Empty
 
             ' Reset for each row so a blank description or an unmatched name cannot carry over the
             ' previous row's IDs.
@@ -567,12 +574,11 @@ Partial Public Class frmMain
             cmdDest.Parameters.AddWithValue("@SubCode", strCode)
             cmdDest.Parameters.AddWithValue("@SubdivisionName", strSub)
 
-            ' A failed insert is skipped without a log entry, and the remaining subdivisions still
-            ' go through.
+            ' A failed insert is logged, and the remaining subdivisions still go through.
             Try
                 cmdDest.ExecuteNonQuery()
             Catch ex As Exception
-
+                WriteLogEntry(strSub & "> exception occurred writing subdivision: " & ex.Message)
             End Try
 
         End While

@@ -25,6 +25,11 @@ Public Class WindowTests
         Assert.True(form.btnConvert.Enabled AndAlso form.grpSource.Enabled)
         Dim log = ReadLog(logFolder)
         Assert.Matches("^Begin conversion \[.+\]\nConverting second owner and seller...\nEnd conversion \[.+\]\n\n\n$", log)
+
+        form.txtLog.Text = Path.Combine(logFolder, "missing")
+        Assert.Throws(Of Reflection.TargetInvocationException)(Sub() Click("btnConvert_Click"))
+        Assert.True(form.btnConvert.Enabled AndAlso form.grpSource.Enabled)
+        Assert.Equal(Cursors.Default, form.Cursor)
     End Sub
 
     <Fact>
