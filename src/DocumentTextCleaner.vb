@@ -41,7 +41,7 @@ Public Class DocumentTextCleaner
                 Case "RecordDate"
                     ' Unlike DocumentDate, a record date that is not usable is replaced by
                     ' 1/1/1900 instead of being cleared.
-                    Dim recDate As String = dirtyField.SingleValue.ToString
+                    Dim recDate As String = dirtyField.SingleValue & String.Empty
                     If IsDate(recDate) AndAlso Year(recDate) > 1800 Then
                         cleanedDocument.RecordDateTime = dirtyField.SingleValue
                     Else
@@ -130,9 +130,13 @@ Public Class DocumentTextCleaner
                 Case "ReturnCity", "ReturnState", "ReturnZip"
                     'deprecated
                 Case "Consideration"
-                    ' CDec parses with the current culture, and text that is not a number raises
-                    ' InvalidCastException out of Clean.
-                    cleanedDocument.Consideration = CDec(dirtyField.SingleValue)
+                    ' CDec parses with the current culture. Text that is not a number is logged
+                    ' and leaves Consideration unset.
+                    If IsNumeric(dirtyField.SingleValue) Then
+                        cleanedDocument.Consideration = CDec(dirtyField.SingleValue)
+                    Else
+                        frmMain.WriteLogEntry(docNumber & "> Invalid consideration " & dirtyField.SingleValue)
+                    End If
                 Case "Notes"
                     cleanedDocument.Notes = dirtyField.SingleValue
                 Case "ReturnDate"

@@ -82,7 +82,7 @@ Partial Public Class frmMain
         tblName = cboDepartments.Text
         ' Every document in this run gets the department picked in the combo box.
         deptID = GetDepartmentID(conDest, tblName)
-        sqlDesc = "SELECT * FROM TBL_TRANSACTIONS_CLERK WHERE ReceivingNumber NOT LIKE '12-%' ORDER BY ReceivingNumber"
+        sqlDesc = "SELECT * FROM TBL_TRANSACTIONS_CLERK WHERE (ReceivingNumber NOT LIKE '12-%' OR ReceivingNumber IS NULL) ORDER BY ReceivingNumber"
         comm.CommandText = sqlDesc
         dataAdapter = New OleDbDataAdapter
         dataAdapter.SelectCommand = comm

@@ -1188,7 +1188,7 @@ Partial Public Class frmMain
             GroomCounty_.SingleValue = sDateString
             DirtyMarriagePartyFields.Add(GroomCounty_)
 
-            Dim GroomBirthPlace = "GroomCity"
+            Dim GroomBirthPlace = "GroomBirthPlace"
             sDateString = String.Empty
             If Not String.IsNullOrEmpty(GroomBirthPlace) Then
                 If Not IsDBNull(drSrc.Item(GroomBirthPlace)) Then
@@ -1747,7 +1747,9 @@ Partial Public Class frmMain
             End If
         Loop
 
-        ' Only the commands are disposed. Both connections stay open and belong to the caller.
+        ' The reader is closed and the commands are disposed. Both connections stay open and
+        ' belong to the caller.
+        drSrc.Close()
         cmdSrc.Dispose()
         cmdSrc2.Dispose()
         cmdDest.Dispose()

@@ -22,7 +22,7 @@ Public Class CleanerTests
     End Sub
 
     <Fact>
-    Public Sub DocumentDatesBefore1801OrUnparseableAreLogged()
+    Public Sub DocumentDatesBefore1801OrUnparseableAndConsiderationsNotNumbersAreLogged()
         Dim log = CaptureLog()
         Dim doc = DocumentTextCleaner.Clean(Fields("DocNumber", S, "D-7", "DocumentDate", D, "2/3/1800",
                                                    "RecordDate", D, "not a date", "ReturnDate", D, "2/3/1801"))
@@ -36,6 +36,11 @@ Public Class CleanerTests
         Assert.Equal(Of Date?)(#4/5/2006 10:30:00 AM#, doc.DocDate)
         Assert.Equal(#4/6/2006 11:00:00 AM#, doc.RecordDateTime)
         Assert.DoesNotContain("D-8", log())
+
+        doc = DocumentTextCleaner.Clean(Fields("DocNumber", S, "D-9", "RecordDate", D, Nothing, "Consideration", S, "N/A"))
+        Assert.Equal(#1/1/1900#, doc.RecordDateTime)
+        Assert.Contains("D-9> Invalid record date . Defaulting to 1/1/1900.", log())
+        Assert.Contains("D-9> Invalid consideration N/A", log())
     End Sub
 
     <Fact>
