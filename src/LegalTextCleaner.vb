@@ -29,7 +29,7 @@ Public Class LegalTextCleaner
                     cleanedLegal.SubdivisionName = subd
                 Case "Block"
                     Dim block As String
-                    block = dirtyField.SingleValue
+                    block = dirtyField.SingleValue & String.Empty
 
                     If block.Length > 3 Then
                         frmMain.WriteLogEntry(docNumber & "> truncating Block " & block)
@@ -38,7 +38,7 @@ Public Class LegalTextCleaner
                     cleanedLegal.Block = block
                 Case "Lot"
                     Dim lot As String
-                    lot = dirtyField.SingleValue
+                    lot = dirtyField.SingleValue & String.Empty
 
                     If lot.Length > 10 Then
                         frmMain.WriteLogEntry(docNumber & "> truncating Lot " & lot)
@@ -47,7 +47,7 @@ Public Class LegalTextCleaner
                     cleanedLegal.Lot = lot
                 Case "Twp"
                     Dim twp As String
-                    twp = dirtyField.SingleValue
+                    twp = dirtyField.SingleValue & String.Empty
                     ' Numeric text is normalized through Val, so "007" becomes "7" and "12.0"
                     ' becomes "12". A value that normalizes to "0" is blanked. Text such as "12N"
                     ' is kept as it is.
@@ -62,7 +62,7 @@ Public Class LegalTextCleaner
                     End If
                     cleanedLegal.Twp = twp
                 Case "Rge"
-                    Dim rge As String = dirtyField.SingleValue
+                    Dim rge As String = dirtyField.SingleValue & String.Empty
                     If IsNumeric(rge) Then
                         Dim newrge As Double = Val(rge & "")
                         rge = newrge.ToString
@@ -74,7 +74,7 @@ Public Class LegalTextCleaner
                     End If
                     cleanedLegal.Rge = rge
                 Case "Sec"
-                    Dim sec As String = dirtyField.SingleValue
+                    Dim sec As String = dirtyField.SingleValue & String.Empty
                     ' Only the exact text "00" is blanked. "5" pads to "05", "0" pads to "00", and
                     ' "123" is cut to "12" and logged.
                     If sec <> "00" Then
@@ -178,9 +178,8 @@ Public Class LegalTextCleaner
                 Case "Sort"
                     Dim sort As Integer
                     ' Assigning text to an Integer converts it implicitly. Fractional text rounds
-                    ' to even, so "2.5" gives 2, and text that is not a number raises
-                    ' InvalidCastException.
-                    sort = dirtyField.SingleValue
+                    ' to even, so "2.5" gives 2, and text that is not a number leaves 0.
+                    If IsNumeric(dirtyField.SingleValue) Then sort = dirtyField.SingleValue
                     cleanedLegal.Sort = sort
                 Case "SurveyName"
                     cleanedLegal.SurveyName = dirtyField.SingleValue
@@ -191,7 +190,8 @@ Public Class LegalTextCleaner
                     End If
             End Select
         Next
-        cleanedLegal.Legal = qtrq
+        ' The quarter codes are the legal only when no Legal field gave it text.
+        If String.IsNullOrEmpty(cleanedLegal.Legal) Then cleanedLegal.Legal = qtrq
         Return cleanedLegal
     End Function
 

@@ -53,6 +53,7 @@ Partial Public Class frmMain
         Dim lngSubdivisionID As Integer
 
         cmdMain.Connection = conSrc
+        strConnection = Replace(Replace(SQLCLIENT_CONSTR, "[database]", txtDestDatabase.Text), "[server]", txtDestSql.Text)
         db.ConnectionString = strConnection
         db.Open()
         cmdScoring.Connection = db
@@ -132,13 +133,14 @@ Partial Public Class frmMain
             strImageFile = String.Empty
         Loop
 
-        ' Only the reader and commands are released here. conSrc and conDest stay open for the
-        ' caller.
+        ' The reader, the commands and db are released here. conSrc and conDest stay open for
+        ' the caller.
         drSrc.Close()
         cmdBlob.Dispose()
         cmdMain.Dispose()
         cmdScoring.Dispose()
         cmdInsert.Dispose()
+        db.Close()
     End Sub
 
     ''' <summary>
@@ -439,6 +441,7 @@ Partial Public Class frmMain
                 ' Every text property of the legal below comes from this cleaned result, not from
                 ' the raw columns.
                 Dim rawData As CleanedUpLegal = LegalTextCleaner.Clean(fields)
+                intLegalSort = rawData.Sort
                 ' Unplatted city and subdivision text is resolved by name here, after cleaning
                 ' rather than from the raw column.
                 Dim cityID As Integer = GetCityID(conDest, rawData.CityName)
@@ -596,6 +599,7 @@ Partial Public Class frmMain
                 fields.Add(field)
 
                 Dim rawData As CleanedUpLegal = LegalTextCleaner.Clean(fields)
+                intLegalSort = rawData.Sort
                 ' Platted rows are resolved with GetCityIDByCode and GetSubIDByCode, unplatted
                 ' rows with GetCityID and GetSubID. The cleaned CityName and SubdivisionName feed
                 ' whichever one is called.

@@ -512,11 +512,11 @@ Partial Public Class frmMain
                 If (strGrantAddress1 & strGrantAddress2 & strGrantCity & strGrantState <> "") And (strGrantZip <> "" Or strGrantZip <> "00000-0000") Then
                     sql = "INSERT INTO PartyAddresses ([PartyID], [Address1], [Address2], [City], [State], [Zip]) VALUES (" & lngPartyID & ", '" & SqlSafe(strGrantAddress1) & "', '" & SqlSafe(strGrantAddress2) & "', '" & SqlSafe(strGrantCity) & "', '" & SqlSafe(strGrantState) & "', '" & SqlSafe(strGrantZip) & "')"
                     cmdExecute.CommandText = sql
-                    ' A failed insert is ignored so the loop continues; such rows leave no entry
-                    ' in the log.
+                    ' A failed insert is logged and the loop continues.
                     Try
                         cmdExecute.ExecuteNonQuery()
                     Catch ex As Exception
+                        WriteLogEntry(strGrantee & "> exception occurred writing party address: " & ex.Message)
                     End Try
                 Else
                     If lngPartyID = 0 Then WriteLogEntry("Document " & strGrantee & " had no grantee in Document Pro.")
@@ -652,6 +652,7 @@ Partial Public Class frmMain
             End If
         Loop
 
+        rdData.Close()
         cmdExecute.Dispose()
         cmdGetData.Dispose()
 

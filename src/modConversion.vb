@@ -19,10 +19,11 @@ Module modConversion
 
         ' The input is one or two quarter tokens separated by a space. A one-letter token means a
         ' half and gets "2"; any other token gets "4". Example: "NE SW" gives "NE4SW4", and "N SW"
-        ' gives "N2SW4".
-        If Trim(lglPart).Contains(" ") Then
+        ' gives "N2SW4". Spaces around and between the tokens are dropped.
+        lglPart = Trim(lglPart)
+        If lglPart.Contains(" ") Then
             q1 = lglPart.Substring(0, lglPart.IndexOf(" "))
-            q2 = lglPart.Substring(lglPart.IndexOf(" ") + 1, lglPart.Length - (lglPart.IndexOf(" ") + 1))
+            q2 = Trim(lglPart.Substring(lglPart.IndexOf(" ") + 1, lglPart.Length - (lglPart.IndexOf(" ") + 1)))
             If q1.Length = 1 Then q1 &= "2" Else q1 &= "4"
             If q2.Length = 1 Then q2 &= "2" Else q2 &= "4"
             q = q1 & q2
@@ -223,12 +224,12 @@ Module modConversion
         Dim s As String
         s = "SELECT RecordDateTime FROM Documents WHERE DocID = " & docid
         cmd.CommandText = s
-        ' With no matching document, ExecuteScalar returns Nothing and the caller gets a null
-        ' date.
-        Dim dt As Date? = cmd.ExecuteScalar
+        ' With no matching document, ExecuteScalar returns Nothing, and with a NULL
+        ' RecordDateTime DBNull; either way the caller gets a null date.
+        Dim dt As Object = cmd.ExecuteScalar
         cmd.Dispose()
 
-        If dt IsNot Nothing Then
+        If dt IsNot Nothing AndAlso Not IsDBNull(dt) Then
             Return dt
         Else
             Return Nothing
