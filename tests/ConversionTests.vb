@@ -147,7 +147,7 @@ Public Class ConversionTests
                   "VALUES ('M1', '9', @p0, @p1, @p2, @p3, 1, 1, 'NATRONA', 'CASPER', 'DOE', 'JANE', 'ROE', 'WY', 'Wyoming', @p4, 1, 1, 'DIVORCE', " &
                   "'JOHN PAUL ROE', 'CO', 'MARY ROE', 'SMITH', 'JOHN', 'WY', 'CASPER', 'MT', 1, 'NONE', 'BOB WHITE', 'MILLS', 'WY', 'SUE GREEN')",
                   #6/7/1990#, #1/1/1900 2:30:00 PM#, #6/9/1990#, #6/20/1990#, #2/3/1965#)
-        FillForm(Form().chkDocs, Form().chkMarriageLicenses)
+        FillForm(Form().chkMarriageLicenses)
 
         Form().Convert()
 
