@@ -51,12 +51,7 @@ Partial Public Class frmMain
 
         ' Each license's document is keyed in ConversionKey, so the table is created when a run
         ' without Documents finds it missing.
-        If HasKeyTable(conDest) = False Then
-            cmdDest.CommandText = "CREATE TABLE ConversionKey ([DocID] int, [DocumentID] varchar(50), [AttachmentID] varchar(50))"
-            cmdDest.ExecuteNonQuery()
-            cmdDest.CommandText = "CREATE INDEX idxID ON ConversionKey (DocID, DocumentID)"
-            cmdDest.ExecuteNonQuery()
-        End If
+        CreateKeyTable(conDest)
 
         ' The LEFT JOINs keep licenses whose officer, ceremony type, race or officiant ids have no
         ' lookup row. For those licenses the aliased columns come back as DBNull, and the IsDBNull

@@ -708,12 +708,7 @@ Partial Public Class frmMain
 
         cmdExecute.Connection = conDest
 
-        If HasKeyTable(conDest) = False Then
-            cmdExecute.CommandText = "CREATE TABLE ConversionKey ([DocID] int, [DocumentID] varchar(50), [AttachmentID] varchar(50))"
-            cmdExecute.ExecuteNonQuery()
-            cmdExecute.CommandText = "CREATE INDEX idxID ON ConversionKey (DocID, DocumentID)"
-            cmdExecute.ExecuteNonQuery()
-        End If
+        CreateKeyTable(conDest)
 
         For Each strDocNumber As String In images.Keys
             If GetKeyId(conDest, strDocNumber) = 0 Then

@@ -82,6 +82,20 @@ Module modConversion
         End If
         cmd.Dispose()
     End Function
+    ''' <summary>
+    ''' Creates the ConversionKey table and its index, which the sections that key documents
+    ''' need, when HasKeyTable finds it missing.
+    ''' </summary>
+    Public Sub CreateKeyTable(ByVal con As SqlConnection)
+        If HasKeyTable(con) Then Return
+        Dim cmd As New SqlCommand
+        cmd.Connection = con
+        cmd.CommandText = "CREATE TABLE ConversionKey ([DocID] int, [DocumentID] varchar(50), [AttachmentID] varchar(50))"
+        cmd.ExecuteNonQuery()
+        cmd.CommandText = "CREATE INDEX idxID ON ConversionKey (DocID, DocumentID)"
+        cmd.ExecuteNonQuery()
+        cmd.Dispose()
+    End Sub
     Public Function GetKeyId(ByVal con As SqlConnection, ByVal doc As String) As Integer
         Dim cmd As New SqlCommand
         cmd.Connection = con
