@@ -13,8 +13,6 @@ Public Class DocumentTextCleaner
                 Case "DocNumber"
                     docNumber = dirtyField.SingleValue
                     cleanedDocument.DocNumber = docNumber
-
-                    cleanedDocument.DocNumber = dirtyField.SingleValue
                 Case "InstrumentCode"
                     Dim instCode As String
                     instCode = dirtyField.SingleValue
@@ -30,7 +28,7 @@ Public Class DocumentTextCleaner
                     ' A missing document date leaves DocDate unset, while an unparseable one, or
                     ' one in 1800 or earlier, clears it and is logged.
                     If dirtyField.SingleValue IsNot Nothing Then
-                        Dim docDate As String = dirtyField.SingleValue.ToString
+                        Dim docDate As String = dirtyField.SingleValue
                         If IsDate(docDate) AndAlso Year(docDate) > 1800 Then
                             cleanedDocument.DocDate = dirtyField.SingleValue
                         Else
@@ -143,7 +141,7 @@ Public Class DocumentTextCleaner
                     ' A missing value leaves ReturnDate unset, and an invalid one, or one in 1800
                     ' or earlier, is cleared.
                     If dirtyField.SingleValue IsNot Nothing Then
-                        Dim returnDate As String = dirtyField.SingleValue.ToString
+                        Dim returnDate As String = dirtyField.SingleValue
                         If IsDate(returnDate) AndAlso Year(returnDate) > 1800 Then
                             cleanedDocument.ReturnDate = dirtyField.SingleValue
                         Else

@@ -7,36 +7,36 @@ Public Class MarriageLicenseTextCleaner
     Public Shared Function Clean(dirtyFields As List(Of DirtyFieldData)) As CleanedUpMarriageLicense
         ' Holds the DocNumber value as the prefix for log lines. Date messages carry it only when
         ' DocNumber comes before that date field in the list.
-        Dim level As String
+        Dim docNumber As String
         Dim marriageLicense As New CleanedUpMarriageLicense
         For Each dirtyField In dirtyFields
             Select Case dirtyField.FieldName
                 Case "DocNumber"
-                    level = dirtyField.SingleValue
-                    marriageLicense.LicenseNumber = level
+                    docNumber = dirtyField.SingleValue
+                    marriageLicense.LicenseNumber = docNumber
                 Case "LicenseNumber"
                     'ignored for now
                 Case "ApplicationDate"
                     ' A missing value leaves the date untouched. Only text that fails the checks
                     ' is logged and cleared.
                     If Not dirtyField.SingleValue Is Nothing Then
-                        Dim applicationDateTemp As String = dirtyField.SingleValue.ToString
+                        Dim applicationDateTemp As String = dirtyField.SingleValue
                         ' IsDate and CDate parse with the current culture. Years up to 1800 count
                         ' as invalid, so "5/1/1800" is rejected and "5/1/1801" is kept.
                         If IsDate(applicationDateTemp) AndAlso Year(CDate(applicationDateTemp)) > 1800 Then
                             marriageLicense.ApplicationDate = CDate(applicationDateTemp)
                         Else
-                            frmMain.WriteLogEntry(level & "> Invalid application date " & applicationDateTemp)
+                            frmMain.WriteLogEntry(docNumber & "> Invalid application date " & applicationDateTemp)
                             marriageLicense.ApplicationDate = Nothing
                         End If
                     End If
                 Case "MarriageDate"
                     If Not dirtyField.SingleValue Is Nothing Then
-                        Dim marriageDateTemp As String = dirtyField.SingleValue.ToString
+                        Dim marriageDateTemp As String = dirtyField.SingleValue
                         If IsDate(marriageDateTemp) AndAlso Year(CDate(marriageDateTemp)) > 1800 Then
                             marriageLicense.MarriageDate = CDate(marriageDateTemp)
                         Else
-                            frmMain.WriteLogEntry(level & "> Invalid marriage date " & marriageDateTemp)
+                            frmMain.WriteLogEntry(docNumber & "> Invalid marriage date " & marriageDateTemp)
                             marriageLicense.MarriageDate = Nothing
                         End If
                     End If
@@ -73,11 +73,11 @@ Public Class MarriageLicenseTextCleaner
                     'deleted for now until mapping finalized
                 Case "ReturnedDate"
                     If Not dirtyField.SingleValue Is Nothing Then
-                        Dim returnedDateTemp As String = dirtyField.SingleValue.ToString
+                        Dim returnedDateTemp As String = dirtyField.SingleValue
                         If IsDate(returnedDateTemp) AndAlso Year(CDate(returnedDateTemp)) > 1800 Then
                             marriageLicense.ReturnedDate = CDate(returnedDateTemp)
                         Else
-                            frmMain.WriteLogEntry(level & "> Invalid returned date " & returnedDateTemp)
+                            frmMain.WriteLogEntry(docNumber & "> Invalid returned date " & returnedDateTemp)
                             marriageLicense.ReturnedDate = Nothing
                         End If
                     End If
@@ -107,11 +107,11 @@ Public Class MarriageLicenseTextCleaner
                     ' Uses the same null, culture and year-after-1800 rules as the application
                     ' date.
                     If Not dirtyField.SingleValue Is Nothing Then
-                        Dim recordedDateTemp As String = dirtyField.SingleValue.ToString
+                        Dim recordedDateTemp As String = dirtyField.SingleValue
                         If IsDate(recordedDateTemp) AndAlso Year(CDate(recordedDateTemp)) > 1800 Then
                             marriageLicense.RecordedDate = CDate(recordedDateTemp)
                         Else
-                            frmMain.WriteLogEntry(level & "> Invalid recorded date " & recordedDateTemp)
+                            frmMain.WriteLogEntry(docNumber & "> Invalid recorded date " & recordedDateTemp)
                             marriageLicense.RecordedDate = Nothing
                         End If
                     End If

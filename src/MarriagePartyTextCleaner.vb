@@ -46,7 +46,7 @@ Public Class MarriagePartyTextCleaner
                 Case "DOB"
                     ' A missing value leaves DOB untouched.
                     If Not dirtyField.SingleValue Is Nothing Then
-                        Dim dobTemp As String = dirtyField.SingleValue.ToString
+                        Dim dobTemp As String = dirtyField.SingleValue
                         ' Years up to 1800 are rejected, and parsing follows the current culture.
                         If IsDate(dobTemp) AndAlso Year(CDate(dobTemp)) > 1800 Then
                             marriageParty.DOB = CDate(dobTemp)
@@ -58,7 +58,7 @@ Public Class MarriagePartyTextCleaner
                     ' A missing value leaves DateEnded untouched. Text that is not a date, or has
                     ' a year of 1800 or earlier, clears it.
                     If Not dirtyField.SingleValue Is Nothing Then
-                        Dim dateEndedTemp As String = dirtyField.SingleValue.ToString
+                        Dim dateEndedTemp As String = dirtyField.SingleValue
                         If IsDate(dateEndedTemp) AndAlso Year(CDate(dateEndedTemp)) > 1800 Then
                             marriageParty.DateEnded = CDate(dateEndedTemp)
                         Else

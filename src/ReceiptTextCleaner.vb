@@ -2,7 +2,6 @@ Public Class ReceiptTextCleaner
 
     Public Shared Function Clean(ByVal dirtyFields As List(Of DirtyFieldData)) As CleanedUpReceipt
         Dim cleanedUpReceipt As New CleanedUpReceipt
-        Dim UserName As String = String.Empty
         ' Every listed field name matches but copies nothing, so the receipt returned is the newly
         ' created one with no input value in it.
         For Each fdata In dirtyFields

@@ -390,7 +390,6 @@ Partial Public Class frmMain
         Dim conDest As New SqlConnection
         Dim strDestSql As String = txtDestSql.Text
         Dim strDestDB As String = txtDestDatabase.Text
-        Dim cmdDest As New SqlCommand
         Dim strLogFile As String = txtLog.Text
 
         'Open the destination connection and do the conversion
@@ -449,16 +448,14 @@ Partial Public Class frmMain
 
         Dim cmdGetData As New OdbcCommand
         Dim cmdExecute As New SqlCommand
-        Dim dapData As New OdbcDataAdapter
         Dim rdData As OdbcDataReader
-        Dim tblData As New DataTable
         Dim sql As String
 
         Dim lngDocID As Integer
         Dim lngGFlag As Integer
         Dim lngGRec As Integer
         Dim lngPartyID As Integer
-        Dim strGrantee As String
+        Dim strDocNumber As String
 
         cmdGetData.Connection = conSrc
         cmdExecute.Connection = conDest
@@ -475,14 +472,14 @@ Partial Public Class frmMain
             Dim strGrantState As String
             Dim strGrantZip As String
 
-            strGrantee = rdData("DocNumber") & ""
+            strDocNumber = rdData("DocNumber") & ""
             ' Numeric document numbers go through Double to drop leading zeros, e.g. "000123"
             ' becomes "123" before the lookup.
-            If IsNumeric(strGrantee) Then
-                Dim dblDoc As Double = Val(strGrantee & "")
-                strGrantee = dblDoc.ToString
+            If IsNumeric(strDocNumber) Then
+                Dim dblDoc As Double = Val(strDocNumber & "")
+                strDocNumber = dblDoc.ToString
             End If
-            lngDocID = GetDocID(conDest, strGrantee)
+            lngDocID = GetDocID(conDest, strDocNumber)
 
             lngGFlag = Val(rdData("GFlag") & "")
             lngGRec = Val(rdData("GRec") & "")
@@ -491,11 +488,11 @@ Partial Public Class frmMain
             lngPartyID = GetPartyID(conDest, lngDocID, lngGRec)
 
             'Get the grantee address
-            If rdData("Addr1") IsNot System.Convert.DBNull Then strGrantAddress1 = Trim(rdData("Addr1")) & "" Else strGrantAddress1 = ""
-            If rdData("Addr2") IsNot System.Convert.DBNull Then strGrantAddress2 = Trim(rdData("Addr2")) & "" Else strGrantAddress2 = ""
-            If rdData("City") IsNot System.Convert.DBNull Then strGrantCity = Trim(rdData("City")) & "" Else strGrantCity = ""
-            If rdData("State") IsNot System.Convert.DBNull Then strGrantState = Trim(rdData("State")) & "" Else strGrantState = ""
-            If rdData("Zip") IsNot System.Convert.DBNull Then strGrantZip = Trim(rdData("Zip")) & "" Else strGrantZip = ""
+            If Not IsDBNull(rdData("Addr1")) Then strGrantAddress1 = Trim(rdData("Addr1")) & "" Else strGrantAddress1 = ""
+            If Not IsDBNull(rdData("Addr2")) Then strGrantAddress2 = Trim(rdData("Addr2")) & "" Else strGrantAddress2 = ""
+            If Not IsDBNull(rdData("City")) Then strGrantCity = Trim(rdData("City")) & "" Else strGrantCity = ""
+            If Not IsDBNull(rdData("State")) Then strGrantState = Trim(rdData("State")) & "" Else strGrantState = ""
+            If Not IsDBNull(rdData("Zip")) Then strGrantZip = Trim(rdData("Zip")) & "" Else strGrantZip = ""
 
             If strGrantZip.Length > 5 Then
                 ' Only a nine-digit zip is reformatted, e.g. "123456789" becomes "12345-6789";
@@ -504,7 +501,7 @@ Partial Public Class frmMain
             End If
 
             'Insert the grantee address.
-            UpdateStatus("Converting party addresses for doc " & strGrantee, False)
+            UpdateStatus("Converting party addresses for doc " & strDocNumber, False)
             ' Records whose party was not found are skipped without a log entry.
             If lngPartyID <> 0 Then
                 ' Because the zip test is met by any zip value, an insert happens only when
@@ -516,10 +513,10 @@ Partial Public Class frmMain
                     Try
                         cmdExecute.ExecuteNonQuery()
                     Catch ex As Exception
-                        WriteLogEntry(strGrantee & "> exception occurred writing party address: " & ex.Message)
+                        WriteLogEntry(strDocNumber & "> exception occurred writing party address: " & ex.Message)
                     End Try
                 Else
-                    If lngPartyID = 0 Then WriteLogEntry("Document " & strGrantee & " had no grantee in Document Pro.")
+                    If lngPartyID = 0 Then WriteLogEntry("Document " & strDocNumber & " had no grantee in Document Pro.")
                 End If
             End If
         Loop
@@ -532,12 +529,8 @@ Partial Public Class frmMain
     Sub ConvertRelatedDocs(ByVal conSrc As OdbcConnection, ByVal conDest As SqlConnection)
 
         Dim cmdGetData As New OdbcCommand
-        Dim cmdGetPrimary As New OdbcCommand
         Dim cmdExecute As New SqlCommand
-        Dim dapData As New OdbcDataAdapter
         Dim rdData As OdbcDataReader
-        Dim tblData As New DataTable
-        Dim intCount As Integer
         Dim sql As String
 
         Dim lngDocID As Integer
@@ -546,7 +539,6 @@ Partial Public Class frmMain
         Dim strDocNumber As String
 
         cmdGetData.Connection = conSrc
-        cmdGetPrimary.Connection = conSrc
         cmdExecute.Connection = conDest
 
         ' DISTINCT works on the raw text, so "0123" and "123" both pass and become the same number
@@ -563,7 +555,7 @@ Partial Public Class frmMain
                 strDocNumber = dblDoc.ToString
             End If
 
-            If rdData("RelatedDocNum") IsNot System.Convert.DBNull Then
+            If Not IsDBNull(rdData("RelatedDocNum")) Then
                 strRelatedDoc = Trim(rdData("RelatedDocNum")) & ""
                 If IsNumeric(strRelatedDoc) Then
                     Dim dblDoc As Double = Val(strRelatedDoc & "")
@@ -573,8 +565,8 @@ Partial Public Class frmMain
                 strRelatedDoc = ""
             End If
 
-            lngDocID = CInt(GetDocID(conDest, strDocNumber) & "")
-            lngRelatedDocID = CInt(GetDocID(conDest, strRelatedDoc) & "")
+            lngDocID = GetDocID(conDest, strDocNumber)
+            lngRelatedDocID = GetDocID(conDest, strRelatedDoc)
 
             ' When the related document resolves to an ID the number is cleared, so
             ' RelatedDocNumber is kept only for references that could not be matched.
@@ -585,7 +577,7 @@ Partial Public Class frmMain
             ' whatever value the lookup returned.
             If lngDocID > 0 Then
                 sql = "INSERT INTO RelatedDocs ([RelatedDocID], [DocID], [RelatedDocNumber], [PartialRelease], [FullRelease], [Released])" & _
-                "VALUES (" & lngRelatedDocID & ", " & lngDocID & ", '" & SqlSafe(strRelatedDoc) & "', " & 0 & ", " & 0 & ", " & 0 & ")"
+                "VALUES (" & lngRelatedDocID & ", " & lngDocID & ", '" & SqlSafe(strRelatedDoc) & "', 0, 0, 0)"
 
                 cmdExecute.CommandText = sql
                 cmdExecute.ExecuteNonQuery()
@@ -607,11 +599,8 @@ Partial Public Class frmMain
     Sub ConvertAssessorNumbers(ByVal conSrc As OdbcConnection, ByVal conDest As SqlConnection)
 
         Dim cmdGetData As New OdbcCommand
-        Dim cmdGetPrimary As New OdbcCommand
         Dim cmdExecute As New SqlCommand
-        Dim dapData As New OdbcDataAdapter
         Dim rdData As OdbcDataReader
-        Dim tblData As New DataTable
         Dim sql As String
 
         Dim lngDocID As Integer
@@ -619,7 +608,6 @@ Partial Public Class frmMain
         Dim strDocNumber As String
 
         cmdGetData.Connection = conSrc
-        cmdGetPrimary.Connection = conSrc
         cmdExecute.Connection = conDest
 
         sql = "SELECT DISTINCT DocNumber, Parcel FROM rcpcl.txt"
@@ -643,7 +631,7 @@ Partial Public Class frmMain
             ' while "012-345" gives 12 and is inserted with its full text.
             If Val(strAssessor & "") <> 0 Then
                 If lngDocID > 0 Then
-                    sql = "INSERT INTO AssessorNumbers (DocID, AssessorNumber, FromReceipt) VALUES (" & lngDocID & ", '" & SqlSafe(strAssessor) & "', " & 0 & ")"
+                    sql = "INSERT INTO AssessorNumbers (DocID, AssessorNumber, FromReceipt) VALUES (" & lngDocID & ", '" & SqlSafe(strAssessor) & "', 0)"
                     cmdExecute.CommandText = sql
                     cmdExecute.ExecuteNonQuery()
                 Else
