@@ -10,7 +10,7 @@
 -- collation does. Date columns are declared DATETIME so the stand-in returns them as dates.
 
 -- ---------------------------------------------------------------------------------------------
--- Instruments (frmMain.2.vb ConvertInstruments: SELECT * FROM TBL_CLERKITEMS)
+-- Instruments (frmMain.Convert.vb ConvertInstruments: SELECT * FROM TBL_CLERKITEMS)
 -- ---------------------------------------------------------------------------------------------
 
 -- ItemID is the instrument code and is compared with Instruments.Code as text.
@@ -20,8 +20,8 @@ CREATE TABLE TBL_CLERKITEMS (
 );
 
 -- ---------------------------------------------------------------------------------------------
--- Documents and parties (frmMain.3.vb ConvertTitleDocs, frmMain.4.vb ConvertDocs,
--- frmMain.6.vb ConvertTitleParties / ConvertParties)
+-- Documents and parties (frmMain.TitleDocuments.vb ConvertTitleDocs, frmMain.Documents.vb ConvertDocs,
+-- frmMain.Parties.vb ConvertTitleParties / ConvertParties)
 -- ---------------------------------------------------------------------------------------------
 
 -- ReceivingNumber LIKE '12-%' rows are title documents, the rest recording documents.
@@ -59,7 +59,7 @@ CREATE TABLE tbl_TransactionItems_CLERK (
 );
 
 -- ---------------------------------------------------------------------------------------------
--- Marriage licenses (frmMain.7.vb ConvertMarriageLicenses)
+-- Marriage licenses (frmMain.MarriageLicenses.vb ConvertMarriageLicenses)
 -- ---------------------------------------------------------------------------------------------
 
 -- OfficerTitle, CeremonyType, BrideRaceID, GroomRaceID and Officient are ids into the lookup
@@ -154,7 +154,7 @@ CREATE TABLE tbl_lk_MarriageOfficientTitle (
 );
 
 -- ---------------------------------------------------------------------------------------------
--- Titles and liens (frmMain.8.vb ConvertTitles_Liens, ConvertSecondOwnerAndSeller,
+-- Titles and liens (frmMain.TitlesAndMaps.vb ConvertTitles_Liens, ConvertSecondOwnerAndSeller,
 -- ConvertVesselCodes)
 -- ---------------------------------------------------------------------------------------------
 
