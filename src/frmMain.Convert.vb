@@ -16,7 +16,7 @@ Partial Public Class frmMain
 
         Dim destSql As String = txtDestSql.Text
         Dim destData As String = txtDestDatabase.Text
-        Dim destConString As String
+        Dim srcConString As String
         Dim strConn As String
         Dim sourceSql As String = txtSrcServer.Text
         Dim sourceData As String = txtSrcData.Text
@@ -25,12 +25,11 @@ Partial Public Class frmMain
         sourceOdbcConn = New System.Data.Odbc.OdbcConnection
         dataConn = New System.Data.OleDb.OleDbConnection
 
-        destConString = SQL_CONSTR
         ' The source connection reuses the OLE DB template, with its placeholders filled from the
         ' source server and database boxes instead of the destination ones.
-        destConString = _
+        srcConString = _
             Replace(Replace(SQL_CONSTR, "[database]", sourceData), "[server]", sourceSql)
-        dataConn.ConnectionString = destConString
+        dataConn.ConnectionString = srcConString
 
         ' Both connections open before the cursor and form state change, so a failed open leaves
         ' the form usable.
@@ -213,7 +212,7 @@ Partial Public Class frmMain
 
             ' A row with a null name is skipped entirely, so no instrument is stored for its code.
             If Not IsDBNull(rsSrc("name")) Then
-                strInstName = Trim(rsSrc("name")) & String.Empty
+                strInstName = Trim(rsSrc("name"))
                 field = New DirtyFieldData
                 field.DataType = ConvertedDataType.String
                 field.FieldName = "InstrumentName"
@@ -221,7 +220,7 @@ Partial Public Class frmMain
                 dirtyFields.Add(field)
 
                 If Not IsDBNull(rsSrc("doc_type")) Then
-                    strInstCode = Trim(rsSrc("doc_type")) & String.Empty
+                    strInstCode = Trim(rsSrc("doc_type"))
                 Else
                     strInstCode = String.Empty
                 End If
@@ -449,7 +448,7 @@ Partial Public Class frmMain
 
             'set our instrument name and description
             If Not IsDBNull(rsSrc("ItemDescription")) Then
-                strInstName = Trim(rsSrc("ItemDescription")) & String.Empty
+                strInstName = Trim(rsSrc("ItemDescription"))
                 field = New DirtyFieldData
                 field.DataType = ConvertedDataType.String
                 field.FieldName = "InstrumentName"
@@ -457,7 +456,7 @@ Partial Public Class frmMain
                 dirtyFields.Add(field)
 
                 'code
-                strInstCode = Trim(rsSrc("ItemID")).ToString
+                strInstCode = Trim(rsSrc("ItemID"))
 
                 field = New DirtyFieldData
                 field.DataType = ConvertedDataType.String
@@ -498,7 +497,7 @@ Partial Public Class frmMain
         Dim daSrc As New OdbcDataAdapter
         Dim dtSrc As New DataTable
         Dim cityList As New Collection 'don't know how to tell if cities already added in db
-        Dim cityCount As Integer = 0
+        Dim cityID As Integer = 0
 
         cmdSrc.Connection = conSrc
         cmdDest.Connection = conDest
@@ -553,12 +552,12 @@ Partial Public Class frmMain
             ' Names longer than 70 characters keep their first 70. The log entry shows the
             ' shortened value.
             If strSub.Length > 70 Then
-                strSub = strSub.Substring(0, 70) & ""
+                strSub = strSub.Substring(0, 70)
                 WriteLogEntry("Truncating subdivision " + strSub)
             End If
             ' Cities are inserted above, before this lookup, so it can find them by description.
             ' The value found is written as the subdivision's CityID.
-            cityCount = GetCityID(conDest, strCity)
+            cityID = GetCityID(conDest, strCity)
 
             ' vbNullString compares equal to "" in VB, so an empty code is stored as "UNKNOWN".
             If strCode = vbNullString Then
@@ -567,7 +566,7 @@ Partial Public Class frmMain
 
             UpdateStatus("Converting Subdivisions " & strSub, False)
             strSql = "INSERT INTO Subdivisions ([CityID], [SubCode], [SubdivisionName]) " & _
-                "VALUES (" & cityCount & ", @SubCode, @SubdivisionName)"
+                "VALUES (" & cityID & ", @SubCode, @SubdivisionName)"
 
             cmdDest.CommandText = strSql
             cmdDest.Parameters.Clear()
