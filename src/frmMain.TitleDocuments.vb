@@ -18,20 +18,15 @@ Partial Public Class frmMain
         Dim cmdSrc2 As New OleDbCommand
         Dim cmdDest As New SqlCommand
         Dim dadSrc As New OleDbDataAdapter
-        Dim rdrSrc As OleDbDataReader
         Dim dtSrc As New DataTable
         Dim intTotalRecords As Integer
-        Dim intCounter As Integer
 
         Dim strSQL As String
-        Dim strWhere As String
-        Dim strOrderBy As String
 
         Dim strDepartment As String
         Dim intDeptID As Integer
 
         Dim drSrc As OleDbDataReader
-        Dim drDest As SqlDataReader
 
         Dim doc As CleanedUpDocument
 
@@ -51,43 +46,16 @@ Partial Public Class frmMain
         Dim dtSrc2 As DataTable
         Dim dValidateDate As Date? = Nothing
 
-        Dim docEvents As List(Of EventLog)
-        Dim dConsideration As Decimal
 
-        Dim i As Integer
-        Dim intPreviousID As Integer
+        Dim intDocID As Integer
 
 #Region " Declare Field Variables "
-        Dim strReceivedFrom As String
-        Dim strReturnTo As String
-        Dim strReturnTo2 As String
-        Dim strReturnTo3 As String
-        Dim strReturnAdd1 As String
-        Dim strReturnAdd2 As String
-        Dim strReturndept1 As String
-        Dim strReturndept2 As String
-        Dim strReturndept3 As String
-        Dim strReturnCity As String
-        Dim strReturnZip As String
-        Dim strUser As String
         Dim intUserID As Integer
-        Dim strItemID As String
-        Dim strInstrument As String
-        Dim strLienAmount As String
-        Dim strNotes As String
         Dim intTransactionID As Integer
-        Dim strPageCount As String
         Dim intPages As Integer
-        Dim strReturnDate As String
         Dim strDocNumber As String
         Dim strDocDate As String
-        Dim strSearchTerm As String
-        Dim strConsideration As String
-        Dim strRecordTime As String
-        Dim strTotalCharges As String
-        Dim dTransAmount As Decimal
         Dim strReceiptNumber As String = String.Empty
-        Dim intReceiptID As Integer = 0
 
 #End Region
 
@@ -100,7 +68,7 @@ Partial Public Class frmMain
         mWarning = False
 
         'Check to see if the ConversionKey table exists.
-        If HasKeyTable(conDest) = False Then
+        If Not HasKeyTable(conDest) Then
             'Create a table to store the doc pro key values.
             strSQL = _
                 "CREATE TABLE ConversionKey ([DocID] int, [DocumentID] varchar(50), [AttachmentID] varchar(50))"
@@ -137,11 +105,7 @@ Partial Public Class frmMain
         While drSrc.Read
             originalDataList = New List(Of DirtyFieldData)
 
-            strDocNumber = string.Empty
-
-            If Not IsDBNull(drSrc("ReceivingNumber")) Then
-                strDocNumber = Trim(CStr(drSrc("ReceivingNumber")))
-            End If
+            strDocNumber = String.Empty
 
             If Not IsDBNull(drSrc("ReceivingNumber")) Then
                 strDocNumber = Trim(CStr(drSrc("ReceivingNumber")))
@@ -151,8 +115,7 @@ Partial Public Class frmMain
                 ' Fallback number when ReceivingNumber is null or blank. Val turns a non-numeric
                 ' TransactionID into 0, so TransactionID 57 gives "C-57" and a bad ID gives "C-0".
                 Dim number As Integer = CInt(Val(drSrc("TransactionID") & ""))
-                Dim strVal As String = "C-" & number.ToString()
-                strDocNumber = strVal
+                strDocNumber = "C-" & number.ToString()
             End If
             ' Zero-pads the part after "12-" to seven digits, so "12-345" becomes "12-0000345".
             ' Numbers longer than ten characters are left unchanged, because PadLeft never
@@ -184,9 +147,7 @@ Partial Public Class frmMain
             originalDataList.Add(dirtyData)
 
             Dim recordDateName As String = "ReceivingDate"
-            Dim recordTimeName As String = String.Empty
             Dim recordDefaultDate As String = "1/1/1900"
-            Dim recordDefaultTime As String = "12:00:00 AM"
 
             Dim strRecordDate As String = String.Empty
             If Not IsDBNull(drSrc(recordDateName)) Then
@@ -269,52 +230,52 @@ Partial Public Class frmMain
 
             ' An empty source column name skips the whole block, so no ReturnCity entry is added
             ' to the list. The same applies to ReturnState, ReturnZip and InstrumentName below.
-            Dim strReturndept1Name As String = ""
-            Dim strReturndept1Value As String = String.Empty
-            If Not String.IsNullOrEmpty(strReturndept1Name) Then
-                If Not IsDBNull(drSrc(strReturndept1Name)) Then
-                    strReturndept1Value = Trim(CStr(drSrc(strReturndept1Name)))
+            Dim strReturnCityName As String = ""
+            Dim strReturnCityValue As String = String.Empty
+            If Not String.IsNullOrEmpty(strReturnCityName) Then
+                If Not IsDBNull(drSrc(strReturnCityName)) Then
+                    strReturnCityValue = Trim(CStr(drSrc(strReturnCityName)))
                 End If
                 dirtyData = New DirtyFieldData
                 dirtyData.DataType = ConvertedDataType.String
                 dirtyData.FieldName = "ReturnCity"
-                dirtyData.SingleValue = strReturndept1Value
+                dirtyData.SingleValue = strReturnCityValue
                 originalDataList.Add(dirtyData)
             End If
 
-            Dim strReturndept2Name As String = ""
-            Dim strReturndept2Value As String = String.Empty
-            If Not String.IsNullOrEmpty(strReturndept2Name) Then
-                If Not IsDBNull(drSrc(strReturndept2Name)) Then
-                    strReturndept2Value = Trim(CStr(drSrc(strReturndept2Name)))
+            Dim strReturnStateName As String = ""
+            Dim strReturnStateValue As String = String.Empty
+            If Not String.IsNullOrEmpty(strReturnStateName) Then
+                If Not IsDBNull(drSrc(strReturnStateName)) Then
+                    strReturnStateValue = Trim(CStr(drSrc(strReturnStateName)))
                 End If
                 dirtyData = New DirtyFieldData
                 dirtyData.DataType = ConvertedDataType.String
                 dirtyData.FieldName = "ReturnState"
-                dirtyData.SingleValue = strReturndept2Value
+                dirtyData.SingleValue = strReturnStateValue
                 originalDataList.Add(dirtyData)
             End If
 
-            Dim strReturndept3Name As String = ""
-            Dim strReturndept3Value As String = String.Empty
-            If Not String.IsNullOrEmpty(strReturndept3Name) Then
-                If Not IsDBNull(drSrc(strReturndept3Name)) Then
-                    strReturndept3Value = Trim(CStr(drSrc(strReturndept3Name)))
+            Dim strReturnZipName As String = ""
+            Dim strReturnZipValue As String = String.Empty
+            If Not String.IsNullOrEmpty(strReturnZipName) Then
+                If Not IsDBNull(drSrc(strReturnZipName)) Then
+                    strReturnZipValue = Trim(CStr(drSrc(strReturnZipName)))
                 End If
                 dirtyData = New DirtyFieldData
                 dirtyData.DataType = ConvertedDataType.String
                 dirtyData.FieldName = "ReturnZip"
-                dirtyData.SingleValue = strReturndept3Value
+                dirtyData.SingleValue = strReturnZipValue
                 originalDataList.Add(dirtyData)
             End If
 
             ' With no user column configured, every document is attributed to user ID 1 and
             ' GetUserID is not called.
             Dim userName As String = ""
-            Dim userValue As String = string.Empty
+            Dim userValue As String = String.Empty
             If Not String.IsNullOrEmpty(userName) Then
                 If Not IsDBNull(drSrc(userName)) Then
-                    userValue = (drSrc(userName) & string.Empty)
+                    userValue = (drSrc(userName) & String.Empty)
                 Else
                     userValue = "docupro"
                 End If
@@ -377,7 +338,7 @@ Partial Public Class frmMain
             Dim strNotesName As String = "Notes"
             ' Val keeps this an integer, so only digits reach the item query built below.
             intTransactionID = CInt(Val(drSrc("TransactionID") & ""))
-            Dim strNotesAllName As String = String.Empty
+            Dim strAllNotes As String = String.Empty
 
             dtSrc2 = New DataTable
 
@@ -391,10 +352,10 @@ Partial Public Class frmMain
             ' them. The row's own Notes column is appended after them.
             For Each row In dtSrc2.Rows
                 If Not IsDBNull(row("Description")) Then
-                    If String.IsNullOrEmpty(strNotesAllName) Then
-                        strNotesAllName &= Trim(CStr(row("Description")))
+                    If String.IsNullOrEmpty(strAllNotes) Then
+                        strAllNotes &= Trim(CStr(row("Description")))
                     Else
-                        strNotesAllName &= Environment.NewLine & Trim(CStr(row("Description")))
+                        strAllNotes &= Environment.NewLine & Trim(CStr(row("Description")))
                     End If
                 End If
             Next row
@@ -402,10 +363,10 @@ Partial Public Class frmMain
 
             If Not String.IsNullOrEmpty(strNotesName) Then
                 If Not IsDBNull(drSrc(strNotesName)) Then
-                    If String.IsNullOrEmpty(strNotesAllName) Then
-                        strNotesAllName &= Trim(CStr(drSrc(strNotesName)))
+                    If String.IsNullOrEmpty(strAllNotes) Then
+                        strAllNotes &= Trim(CStr(drSrc(strNotesName)))
                     Else
-                        strNotesAllName &= Environment.NewLine & Trim(CStr(drSrc(strNotesName)))
+                        strAllNotes &= Environment.NewLine & Trim(CStr(drSrc(strNotesName)))
                     End If
                 End If
             End If
@@ -413,7 +374,7 @@ Partial Public Class frmMain
             dirtyData = New DirtyFieldData
             dirtyData.DataType = ConvertedDataType.String
             dirtyData.FieldName = "Notes"
-            dirtyData.SingleValue = strNotesAllName
+            dirtyData.SingleValue = strAllNotes
             originalDataList.Add(dirtyData)
 
             Dim strPagecountName As String = ""
@@ -428,7 +389,6 @@ Partial Public Class frmMain
             'Return Date
             Dim strReturnDateName As String = "ReturnDate"
             Dim strReturnDateValue As String = String.Empty
-            Dim dReturnDate As Date? = Nothing
             If Not String.IsNullOrEmpty(strReturnDateName) Then
                 If Not IsDBNull(drSrc(strReturnDateName)) Then
                     ' Only the date part is kept. A value that is not a date leaves ReturnDate
@@ -530,7 +490,7 @@ Partial Public Class frmMain
             dbDoc.ReturnZip = strReturnZipcode
             dbDoc.FileNumber = String.Empty
             dbDoc.OldDocNumber = String.Empty
-            dbDoc.Paid = CDec(0.0)
+            dbDoc.Paid = 0D
             dbDoc.eVendorID = 0
             dbDoc.ReceivedFrom = doc.ReceivedFrom
             dbDoc.TitleNumber = String.Empty
@@ -546,11 +506,11 @@ Partial Public Class frmMain
             ' This DocID links the ConversionKey row, both event entries, the book/page record,
             ' the receipt item and the transactions. It relies on no other inserts into Documents
             ' between the store and this query.
-            intPreviousID = CInt(cmdDest.ExecuteScalar())
+            intDocID = CInt(cmdDest.ExecuteScalar())
 
             'Log the ID in our key table.
             strSQL = "INSERT INTO ConversionKey ([DocID], [DocumentID], [AttachmentID]) VALUES (" & _
-                    intPreviousID & ", '" & modConversion.SqlSafe(strDocNumber) & "', '')"
+                    intDocID & ", '" & modConversion.SqlSafe(strDocNumber) & "', '')"
             cmdDest.CommandText = strSQL
             cmdDest.ExecuteNonQuery()
 
@@ -565,7 +525,7 @@ Partial Public Class frmMain
             ' through the current culture's formats and drops fractions of a second.
             evImport.EventDateTime = CDate(Now.ToLongTimeString & " " & Now.ToShortDateString)
             evImport.UserID = 1
-            evImport.ItemID = intPreviousID
+            evImport.ItemID = intDocID
             evImport.WorkStation = GetMachineName()
             lsEvents.Add(evImport)
 
@@ -575,7 +535,7 @@ Partial Public Class frmMain
             evCreate.Details = "Document " & strDocNumber & " created."
             evCreate.ItemType = EventLog.DefinedType.DocItm
             evCreate.EventDateTime = dtCreation
-            evCreate.ItemID = intPreviousID
+            evCreate.ItemID = intDocID
             evCreate.UserID = 1
             evCreate.WorkStation = GetMachineName()
             lsEvents.Add(evCreate)
@@ -587,7 +547,7 @@ Partial Public Class frmMain
                 evModified.Details = "Document " & strDocNumber & " was modified."
                 evModified.ItemType = EventLog.DefinedType.DocItm
                 evModified.EventDateTime = dtCreation
-                evModified.ItemID = intPreviousID
+                evModified.ItemID = intDocID
                 evModified.UserID = 1
                 evModified.WorkStation = String.Empty
                 lsEvents.Add(evModified)
@@ -596,11 +556,11 @@ Partial Public Class frmMain
             DataController.EventLogProvider.StoreEventLogs(lsEvents)
 
             'Check and create a new instrument if the doc has no instrument 
-            Dim dInst As Integer = GetInstIDByCode(conDest, strItemIDValue)
+            Dim intInstID As Integer = GetInstIDByCode(conDest, strItemIDValue)
 
             ' A code with no matching instrument gets a new instrument that uses the code as both
             ' name and code, plus a log entry.
-            If dInst = 0 Then
+            If intInstID = 0 Then
                 Dim dbInst As Instrument = New Instrument
                 dbInst.Name = strItemIDValue
                 dbInst.Code = strItemIDValue
@@ -608,7 +568,7 @@ Partial Public Class frmMain
                 dbInst.Party1 = String.Empty
                 dbInst.Party2 = String.Empty
                 DataController.Instruments.StoreInstrument(dbInst)
-                dInst = GetInstIDByCode(conDest, strItemIDValue)
+                intInstID = GetInstIDByCode(conDest, strItemIDValue)
                 WriteLogEntry(strDocNumber & "> Instrument not found. Added new " & _
                     "instrument using code " & strItemIDValue & " for the name and code fields.")
             End If
@@ -623,8 +583,8 @@ Partial Public Class frmMain
             End If
 
             dbDocIns = New DocumentInstrument
-            dbDocIns.DocumentId = intPreviousID
-            dbDocIns.InstrumentId = dInst
+            dbDocIns.DocumentId = intDocID
+            dbDocIns.InstrumentId = intInstID
             dbDocIns.Book = strBook
             dbDocIns.Page = strPage
 
@@ -636,27 +596,27 @@ Partial Public Class frmMain
                 Dim dbReceiptItem As ReceiptItem = New ReceiptItem()
 
                 dbReceiptItem.ReceiptID = intNewReceiptID
-                dbReceiptItem.DocID = intPreviousID
-                dbReceiptItem.InstrumentID = dInst
+                dbReceiptItem.DocID = intDocID
+                dbReceiptItem.InstrumentID = intInstID
                 dbReceiptItem.ChargeTotal = dTransactionTotal
 
                 dbReceiptItems.Add(dbReceiptItem)
                 DataController.receiptitem.StoreReceiptItems(dbReceiptItems)
 
-                Dim intNewReceiptitemID As Integer = 0
+                Dim intNewReceiptItemID As Integer = 0
                 strSQL = "SELECT IDENT_CURRENT('ReceiptItems')"
                 cmdDest.CommandText = strSQL
                 ' Same rule as the other identity reads: this is the last ReceiptItems identity
                 ' from any session.
-                intNewReceiptitemID = CInt(cmdDest.ExecuteScalar())
+                intNewReceiptItemID = CInt(cmdDest.ExecuteScalar())
 
                 Dim dbTrans As Transaction
                 Dim lsTrans As List(Of Transaction) = New List(Of Transaction)
 
                 dbTrans = New Transaction
                 dbTrans.ReceiptID = intNewReceiptID
-                dbTrans.ReceiptItemID = intNewReceiptitemID
-                dbTrans.DocID = intPreviousID
+                dbTrans.ReceiptItemID = intNewReceiptItemID
+                dbTrans.DocID = intDocID
                 dbTrans.AccountID = 1
                 ' The two entries cancel out. A 25.00 total gives a -25.00 charge on account 1 and
                 ' a +25.00 cash payment on account 0.
@@ -666,8 +626,8 @@ Partial Public Class frmMain
 
                 dbTrans = New Transaction
                 dbTrans.ReceiptID = intNewReceiptID
-                dbTrans.ReceiptItemID = intNewReceiptitemID
-                dbTrans.DocID = intPreviousID
+                dbTrans.ReceiptItemID = intNewReceiptItemID
+                dbTrans.DocID = intDocID
                 dbTrans.AccountID = 0
                 dbTrans.Amount = dTransactionTotal
                 dbTrans.PaymentType = "Cash"
