@@ -32,20 +32,19 @@ Partial Public Class frmMain
         Dim docList As List(Of Domain.Document)
         Dim dtCreated, dtModified As DateTime
         Dim dtDetails As DataTable
-        Dim dtReturned As Nullable(Of DateTime)
         Dim eventLogs As List(Of Domain.EventLog)
         Dim amt As Decimal
         Dim rcptID, docID, userID, instID, pages, modCount As Integer
 
-        Dim docNum, instName, receiptNumb, code As String
-        Dim instParty1, instParty2 As String
-        Dim recDteTme, retDte As String
+        Dim instName, receiptNumb, code As String
+        Dim codeCol, instNameCol As String
+        Dim recDteTme, recDteCol As String
         Dim docDte As String
-        Dim feNumb, csum, mrtDte, mrtDteBk As String
-        Dim tblName, dteDef, tmeDef As String
-        Dim retTo1, retAdd2, retAdd1, retCity, retState, retZip, notes, [operator] As String
+        Dim pagesCol, docNumber, retDteCol, retDteVal As String
+        Dim deptName, dteDef As String
+        Dim retTo1, retAdd2, retAdd1, retCity, retState, retZip, colName, retTo As String
         Dim rcvFrm As String
-        Dim zipVal, userCol As String
+        Dim userCol As String
         Dim currUser As String
 
         Dim iID As Integer
@@ -54,7 +53,6 @@ Partial Public Class frmMain
         Dim row As Object
         Dim recCount As Integer
         Dim rcpt As Receipt
-        Dim event1 As Domain.EventLog
         Dim theInst As Instrument
         Dim receiptItems As List(Of ReceiptItem)
         Dim recItem As ReceiptItem
@@ -69,7 +67,7 @@ Partial Public Class frmMain
 
         ' The key table is created only once. Each row maps a new destination DocID to its source
         ' receiving number, which ties converted documents back to the source.
-        If (HasKeyTable(conDest) = False) Then
+        If Not HasKeyTable(conDest) Then
             sqlDesc = "CREATE TABLE ConversionKey ([DocID] int, [DocumentID] varchar(50), [AttachmentID] varchar(50))"
             sqlComm.CommandText = sqlDesc
             sqlComm.ExecuteNonQuery()
@@ -79,9 +77,9 @@ Partial Public Class frmMain
             sqlComm.ExecuteNonQuery()
         End If
 
-        tblName = cboDepartments.Text
+        deptName = cboDepartments.Text
         ' Every document in this run gets the department picked in the combo box.
-        deptID = GetDepartmentID(conDest, tblName)
+        deptID = GetDepartmentID(conDest, deptName)
         sqlDesc = "SELECT * FROM TBL_TRANSACTIONS_CLERK WHERE (ReceivingNumber NOT LIKE '12-%' OR ReceivingNumber IS NULL) ORDER BY ReceivingNumber"
         comm.CommandText = sqlDesc
         dataAdapter = New OleDbDataAdapter
@@ -95,39 +93,34 @@ Partial Public Class frmMain
         While drCur.Read
             dirtyDoc = New List(Of DirtyFieldData)
 
-            receiptNumb = "ReceivingNumber"
-            csum = String.Empty
-            If Not IsDBNull(drCur.Item(receiptNumb)) Then
-                csum = Trim(drCur.Item(receiptNumb))
-            End If
-
-            If Not IsDBNull(drCur.Item(receiptNumb)) Then
-                csum = Trim(drCur.Item(receiptNumb))
+            colName = "ReceivingNumber"
+            docNumber = String.Empty
+            If Not IsDBNull(drCur.Item(colName)) Then
+                docNumber = Trim(drCur.Item(colName))
             End If
 
             ' An empty receiving number falls back to "C-" plus the TransactionID. For example, ID
             ' 57 gives "C-57". A null or non-numeric ID gives "C-0".
-            If (String.IsNullOrEmpty(csum)) Then
-                docNum = "C-" & CInt(Val(drCur.Item("TransactionID") & "")).ToString
-                csum = docNum
+            If (String.IsNullOrEmpty(docNumber)) Then
+                docNumber = "C-" & CInt(Val(drCur.Item("TransactionID") & "")).ToString
             End If
 
             ' Pads the digits after "12-" to seven places, so "12-345" becomes "12-0000345".
             ' Numbers longer than ten characters are kept as they are.
-            If csum.StartsWith("12-") AndAlso csum.Length <= 10 Then
-                csum = Microsoft.VisualBasic.Left(csum, 3) & CStr(csum.Substring(3, csum.Length - 3)).PadLeft(7, "0"c)
+            If docNumber.StartsWith("12-") AndAlso docNumber.Length <= 10 Then
+                docNumber = Microsoft.VisualBasic.Left(docNumber, 3) & docNumber.Substring(3, docNumber.Length - 3).PadLeft(7, "0"c)
             End If
 
             field = New DirtyFieldData
             field.DataType = ConvertedDataType.String
             field.FieldName = "DocNumber"
-            field.SingleValue = csum
+            field.SingleValue = docNumber
             dirtyDoc.Add(field)
 
-            instName = "InstrumentDate"
+            colName = "InstrumentDate"
             docDte = String.Empty
-            If Not IsDBNull(drCur.Item(instName)) Then
-                docDte = Trim(drCur.Item(instName))
+            If Not IsDBNull(drCur.Item(colName)) Then
+                docDte = Trim(drCur.Item(colName))
             End If
 
             field = New DirtyFieldData
@@ -136,21 +129,19 @@ Partial Public Class frmMain
             field.SingleValue = docDte
             dirtyDoc.Add(field)
 
-            retDte = "ReceivingDate"
-            recDteTme = ""
+            recDteCol = "ReceivingDate"
             dteDef = "1/1/1900"
-            tmeDef = "12:00:00 AM"
             'Get receiving date
             recDteTme = String.Empty
             ' A null receiving date leaves the field empty. A value that is not a date becomes
             ' 1/1/1900 with no time.
-            If Not IsDBNull(drCur.Item(retDte)) Then
-                recDteTme = Trim(drCur.Item(retDte))
+            If Not IsDBNull(drCur.Item(recDteCol)) Then
+                recDteTme = Trim(drCur.Item(recDteCol))
 
                 If (Not String.IsNullOrEmpty(recDteTme) AndAlso IsDate(recDteTme)) Then
                     ' Rebuilds the value as separate date and time text. Both parse and format
                     ' with the current culture.
-                    recDteTme = DateValue(Trim((drCur.Item(retDte)))) & " " & TimeValue(Trim(drCur.Item(retDte)))
+                    recDteTme = DateValue(Trim(drCur.Item(recDteCol))) & " " & TimeValue(Trim(drCur.Item(recDteCol)))
                 Else
                     recDteTme = DateValue(dteDef)
                 End If
@@ -162,12 +153,12 @@ Partial Public Class frmMain
             field.SingleValue = recDteTme
             dirtyDoc.Add(field)
 
-            notes = "ReceiveFrom"
+            colName = "ReceiveFrom"
             rcvFrm = String.Empty
             ' Each source column name sits in a variable. Setting one to an empty string skips
             ' that column.
-            If Not String.IsNullOrEmpty(notes) AndAlso Not IsDBNull(drCur.Item(notes)) Then
-                rcvFrm = Trim(drCur.Item(notes))
+            If Not String.IsNullOrEmpty(colName) AndAlso Not IsDBNull(drCur.Item(colName)) Then
+                rcvFrm = Trim(drCur.Item(colName))
             End If
 
             field = New DirtyFieldData
@@ -177,82 +168,82 @@ Partial Public Class frmMain
             dirtyDoc.Add(field)
 
             retTo1 = "ReturnTo1"
-            [operator] = String.Empty
+            retTo = String.Empty
             If Not String.IsNullOrEmpty(retTo1) AndAlso Not IsDBNull(drCur.Item(retTo1)) Then
-                [operator] = Trim(drCur.Item(retTo1))
+                retTo = Trim(drCur.Item(retTo1))
             End If
 
             field = New DirtyFieldData
             field.DataType = ConvertedDataType.String
             field.FieldName = "ReturnTo"
-            field.SingleValue = [operator]
+            field.SingleValue = retTo
             dirtyDoc.Add(field)
 
-            retAdd1 = "ReturnTo2"
-            retAdd2 = String.Empty
-            If Not String.IsNullOrEmpty(retAdd1) AndAlso Not IsDBNull(drCur.Item(retAdd1)) Then
-                retAdd2 = Trim(drCur.Item(retAdd1))
+            colName = "ReturnTo2"
+            retAdd1 = String.Empty
+            If Not String.IsNullOrEmpty(colName) AndAlso Not IsDBNull(drCur.Item(colName)) Then
+                retAdd1 = Trim(drCur.Item(colName))
             End If
 
             field = New DirtyFieldData
             field.DataType = ConvertedDataType.String
             field.FieldName = "ReturnAdd1"
-            field.SingleValue = retAdd2
+            field.SingleValue = retAdd1
             dirtyDoc.Add(field)
 
-            retAdd2 = "ReturnTo3"
-            retAdd1 = String.Empty
-            If Not String.IsNullOrEmpty(retAdd2) AndAlso Not IsDBNull(drCur.Item(retAdd2)) Then
-                retAdd1 = Trim(drCur.Item(retAdd2))
+            colName = "ReturnTo3"
+            retAdd2 = String.Empty
+            If Not String.IsNullOrEmpty(colName) AndAlso Not IsDBNull(drCur.Item(colName)) Then
+                retAdd2 = Trim(drCur.Item(colName))
             End If
 
             field = New DirtyFieldData
             field.DataType = ConvertedDataType.String
             field.FieldName = "ReturnAdd2"
-            field.SingleValue = retAdd1
+            field.SingleValue = retAdd2
             dirtyDoc.Add(field)
 
-            retCity = ""
-            retState = String.Empty
+            colName = ""
+            retCity = String.Empty
             ' With an empty column name, no ReturnCity field is added at all. The same holds for
             ' the state, zip, user and instrument name blocks below.
-            If Not String.IsNullOrEmpty(retCity) Then
-                If Not IsDBNull(drCur.Item(retCity)) Then
-                    retState = Trim(drCur.Item(retCity))
+            If Not String.IsNullOrEmpty(colName) Then
+                If Not IsDBNull(drCur.Item(colName)) Then
+                    retCity = Trim(drCur.Item(colName))
                 End If
 
                 field = New DirtyFieldData
                 field.DataType = ConvertedDataType.String
                 field.FieldName = "ReturnCity"
-                field.SingleValue = retState
+                field.SingleValue = retCity
                 dirtyDoc.Add(field)
             End If
 
-            retState = ""
-            retZip = String.Empty
-            If Not String.IsNullOrEmpty(retState) Then
-                If Not IsDBNull(drCur.Item(retState)) Then
-                    retZip = Trim(drCur.Item(retState))
+            colName = ""
+            retState = String.Empty
+            If Not String.IsNullOrEmpty(colName) Then
+                If Not IsDBNull(drCur.Item(colName)) Then
+                    retState = Trim(drCur.Item(colName))
                 End If
 
                 field = New DirtyFieldData
                 field.DataType = ConvertedDataType.String
                 field.FieldName = "ReturnState"
-                field.SingleValue = retZip
+                field.SingleValue = retState
                 dirtyDoc.Add(field)
             End If
 
-            retZip = ""
-            zipVal = String.Empty
-            If Not String.IsNullOrEmpty(retZip) Then
-                If Not IsDBNull(drCur.Item(retZip)) Then
-                    zipVal = Trim(drCur.Item(retZip))
+            colName = ""
+            retZip = String.Empty
+            If Not String.IsNullOrEmpty(colName) Then
+                If Not IsDBNull(drCur.Item(colName)) Then
+                    retZip = Trim(drCur.Item(colName))
                 End If
 
                 field = New DirtyFieldData
                 field.DataType = ConvertedDataType.String
                 field.FieldName = "ReturnZip"
-                field.SingleValue = zipVal
+                field.SingleValue = retZip
                 dirtyDoc.Add(field)
             End If
 
@@ -279,11 +270,11 @@ Partial Public Class frmMain
 
             ' ItemID is the instrument code. The same value is used later to look up or add the
             ' instrument.
-            instParty1 = "ItemID"
+            codeCol = "ItemID"
             code = String.Empty
-            If Not String.IsNullOrEmpty(instParty1) Then
-                If Not IsDBNull(drCur.Item(instParty1)) Then
-                    code = Trim(drCur.Item(instParty1))
+            If Not String.IsNullOrEmpty(codeCol) Then
+                If Not IsDBNull(drCur.Item(codeCol)) Then
+                    code = Trim(drCur.Item(codeCol))
                 End If
 
                 field = New DirtyFieldData
@@ -293,11 +284,11 @@ Partial Public Class frmMain
                 dirtyDoc.Add(field)
             End If
 
-            instParty2 = ""
+            instNameCol = ""
             instName = String.Empty
-            If Not String.IsNullOrEmpty(instParty2) Then
-                If Not IsDBNull(drCur.Item(instParty2)) Then
-                    instName = Trim(drCur.Item(instParty2))
+            If Not String.IsNullOrEmpty(instNameCol) Then
+                If Not IsDBNull(drCur.Item(instNameCol)) Then
+                    instName = Trim(drCur.Item(instNameCol))
                 End If
 
                 field = New DirtyFieldData
@@ -307,15 +298,13 @@ Partial Public Class frmMain
                 dirtyDoc.Add(field)
             End If
 
-            notes = "LienAmount"
-            receiptNumb = String.Empty
+            colName = "LienAmount"
             consid = 0.0D
-            If Not String.IsNullOrEmpty(notes) Then
+            If Not String.IsNullOrEmpty(colName) Then
                 ' Val reads only the leading numeric part. "1,500.00" yields 1, and text that does
                 ' not start with a number yields 0.
-                If Not IsDBNull(drCur.Item(notes)) Then
-                    receiptNumb = Trim(drCur.Item(notes))
-                    consid = Val(receiptNumb & String.Empty)
+                If Not IsDBNull(drCur.Item(colName)) Then
+                    consid = Val(Trim(drCur.Item(colName)))
                 End If
             End If
 
@@ -325,7 +314,7 @@ Partial Public Class frmMain
             field.SingleValue = CStr(consid)
             dirtyDoc.Add(field)
 
-            notes = "Notes"
+            colName = "Notes"
             iID = Val(drCur.Item("TransactionID") & "")
             docNotes = String.Empty
 
@@ -351,12 +340,12 @@ Partial Public Class frmMain
             dtDetails.Clear()
 
             'get the doc notes
-            If Not String.IsNullOrEmpty(notes) Then
-                If Not IsDBNull(drCur.Item(notes)) Then
+            If Not String.IsNullOrEmpty(colName) Then
+                If Not IsDBNull(drCur.Item(colName)) Then
                     If (String.IsNullOrEmpty(docNotes)) Then
-                        docNotes = docNotes & Trim(drCur.Item(notes))
+                        docNotes = docNotes & Trim(drCur.Item(colName))
                     Else
-                        docNotes = docNotes & Environment.NewLine & Trim(drCur.Item(notes))
+                        docNotes = docNotes & Environment.NewLine & Trim(drCur.Item(colName))
                     End If
                 End If
             End If
@@ -367,25 +356,24 @@ Partial Public Class frmMain
             field.SingleValue = docNotes
             dirtyDoc.Add(field)
 
-            feNumb = ""
+            pagesCol = ""
             ' There is no page-count column, so every document records one page.
             pages = 1
 
-            If Not String.IsNullOrEmpty(feNumb) Then
-                If Not IsDBNull(drCur.Item(feNumb)) Then
-                    pages = Val(drCur.Item(feNumb) & String.Empty)
+            If Not String.IsNullOrEmpty(pagesCol) Then
+                If Not IsDBNull(drCur.Item(pagesCol)) Then
+                    pages = Val(drCur.Item(pagesCol) & String.Empty)
                 End If
             End If
 
-            mrtDte = "ReturnDate"
-            mrtDteBk = String.Empty
-            dtReturned = Nothing
-            If Not String.IsNullOrEmpty(mrtDte) Then
+            retDteCol = "ReturnDate"
+            retDteVal = String.Empty
+            If Not String.IsNullOrEmpty(retDteCol) Then
                 ' Only the date part of the return date is kept. A value that is not a date leaves
                 ' the field empty.
-                If Not IsDBNull(drCur.Item(mrtDte)) Then
-                    If IsDate(drCur.Item(mrtDte)) Then
-                        mrtDteBk = DateValue(drCur.Item(mrtDte))
+                If Not IsDBNull(drCur.Item(retDteCol)) Then
+                    If IsDate(drCur.Item(retDteCol)) Then
+                        retDteVal = DateValue(drCur.Item(retDteCol))
                     End If
                 End If
             End If
@@ -393,14 +381,14 @@ Partial Public Class frmMain
             field = New DirtyFieldData
             field.DataType = ConvertedDataType.Date
             field.FieldName = "ReturnDate"
-            field.SingleValue = mrtDteBk
+            field.SingleValue = retDteVal
             dirtyDoc.Add(field)
 
             ' From here on, document values come from cleanDoc. The exceptions are pages, code,
             ' amt, book and page, which are read from the source directly.
             cleanDoc = DocumentTextCleaner.Clean(dirtyDoc)
 
-            UpdateStatus("Converting doc " & csum, False)
+            UpdateStatus("Converting doc " & docNumber, False)
 
             'insert the receipt
             amt = 0.0D
@@ -446,15 +434,15 @@ Partial Public Class frmMain
 
             ' The cleaner must return a non-null state here. Any value that is not two characters
             ' goes through the lookup, and an empty result is logged and then stored empty.
-            If Not retState.Length = 2 Then
+            If retState.Length <> 2 Then
                 retState = modConversion.GetStateAbbrev(conDest, retState)
                 If retState = "" Then
-                    WriteLogEntry(csum & "> invalid return state " & cleanDoc.ReturnState)
+                    WriteLogEntry(docNumber & "> invalid return state " & cleanDoc.ReturnState)
                 End If
             End If
             ' For example, "12345-67890" is stored as "12345-6789".
             If retZip.Length > 10 Then
-                WriteLogEntry(csum & "> truncating return zip " & retZip)
+                WriteLogEntry(docNumber & "> truncating return zip " & retZip)
                 retZip = retZip.Substring(0, 10)
             End If
 
@@ -501,29 +489,28 @@ Partial Public Class frmMain
             docID = CInt(sqlComm.ExecuteScalar)
 
             ' The source number is stored as DocumentID. AttachmentID is left empty.
-            sqlDesc = "INSERT INTO ConversionKey ([DocID], [DocumentID], [AttachmentID]) VALUES (" & docID & ", '" & modConversion.SqlSafe(csum) & "', '')"
+            sqlDesc = "INSERT INTO ConversionKey ([DocID], [DocumentID], [AttachmentID]) VALUES (" & docID & ", '" & modConversion.SqlSafe(docNumber) & "', '')"
             sqlComm.CommandText = sqlDesc
             sqlComm.ExecuteNonQuery()
 
             eventLogs = New List(Of Domain.EventLog)
 
             'Add the event log
-            event1 = New Domain.EventLog
-            event1.Title = "Converted"
-            event1.Details = "Document " & csum & " was converted into Document Pro."
-            event1.ItemType = EventLogItemType.DocumentEvent
+            eventDoc = New Domain.EventLog
+            eventDoc.Title = "Converted"
+            eventDoc.Details = "Document " & docNumber & " was converted into Document Pro."
+            eventDoc.ItemType = EventLogItemType.DocumentEvent
             ' The time is rebuilt from long time and short date text, which drops fractions of a
             ' second. The result is parsed with the current culture.
-            event1.EventDateTime = CDate(Now.ToLongTimeString & " " & Now.ToShortDateString)
-            event1.UserID = 1
-            event1.ItemID = docID
-            event1.WorkStation = GetMachineName()
-            eventDoc = event1
+            eventDoc.EventDateTime = CDate(Now.ToLongTimeString & " " & Now.ToShortDateString)
+            eventDoc.UserID = 1
+            eventDoc.ItemID = docID
+            eventDoc.WorkStation = GetMachineName()
             eventLogs.Add(eventDoc)
 
             eventNew = New Domain.EventLog
             eventNew.Title = "Created"
-            eventNew.Details = "Document " & csum & " created."
+            eventNew.Details = "Document " & docNumber & " created."
             eventNew.ItemType = EventLogItemType.DocumentEvent
             eventNew.EventDateTime = dtCreated
             eventNew.ItemID = docID
@@ -533,16 +520,15 @@ Partial Public Class frmMain
 
             'update the event log
             If modCount > 0 Then
-                event1 = New Domain.EventLog
-                event1.Title = "Modified"
-                event1.Details = "Document " & csum & " was modified."
-                event1.ItemType = EventLogItemType.DocumentEvent
-                event1.EventDateTime = dtCreated
-                event1.ItemID = docID
-                event1.UserID = 1
-                event1.WorkStation = String.Empty
-                eventDoc = event1
-                eventLogs.Add(eventDoc)
+                eventDoc = New Domain.EventLog
+                eventDoc.Title = "Modified"
+                eventDoc.Details = "Document " & docNumber & " was modified."
+                eventDoc.ItemType = EventLogItemType.DocumentEvent
+                eventDoc.EventDateTime = dtCreated
+                eventDoc.ItemID = docID
+                eventDoc.UserID = 1
+                eventDoc.WorkStation = String.Empty
+                    eventLogs.Add(eventDoc)
             End If
 
             DataController.EventLogProvider.StoreEventLogs(eventLogs)
@@ -561,7 +547,7 @@ Partial Public Class frmMain
                 theInst.Party2 = String.Empty
                 DataController.Instruments.StoreInstrument(theInst)
                 instID = GetInstIDByCode(conDest, code)
-                WriteLogEntry(csum & "> Instrument not found. Added new instrument using code " & code & " for the name and code fields.")
+                WriteLogEntry(docNumber & "> Instrument not found. Added new instrument using code " & code & " for the name and code fields.")
             End If
 
             instBook = String.Empty
