@@ -31,10 +31,8 @@ Partial Public Class frmMain
         Dim dtModified As Date
         Dim strAccess As String = String.Empty
         Dim strDocNumber As String
-        Dim lngDocID As Integer, lngWorkFlowID As Integer
-        Dim strTifName As String, strSourcePath As String, strDestinationPath As String
-        Dim strData As String
-        Dim strDocumentName As String
+        Dim strTifName As String
+        Dim strBlobTable As String
         Dim strLastTwnRng As String = String.Empty, strLastSection As String = String.Empty, strImageDir As String = String.Empty
         Dim lngLegalSort As Integer = 0
         Dim strStartDocID As String = String.Empty
@@ -47,10 +45,7 @@ Partial Public Class frmMain
         Dim lngScore As Decimal = 0
         Dim strTopCount As String = String.Empty
         Dim strTopClause As String = String.Empty
-        Dim strTitleSouEro As String = String.Empty
         Dim lngCityID As Integer = 0
-        Dim strFieldName As String, strSQLField As String
-        Dim lngSubdivisionID As Integer
 
         cmdMain.Connection = conSrc
         strConnection = Replace(Replace(SQLCLIENT_CONSTR, "[database]", txtDestDatabase.Text), "[server]", txtDestSql.Text)
@@ -108,21 +103,21 @@ Partial Public Class frmMain
             ' CStr throw and ends the run.
             dtModified = CDate(DateValue(CStr(drSrc.Item("MODIFICATIONDATE"))) & " " & TimeValue(CStr(drSrc.Item("MODIFICATIONDATE"))))
 
-            strDocumentName = String.Empty
+            strBlobTable = String.Empty
             strSQL = "SELECT DOCUMENTDATA FROM DOCUMENTDATA WHERE DOCUMENTID = '" & SqlSafe(strDocNumber) & "'"
             cmdBlob.CommandText = strSQL
             ' The image may sit in either of two tables. DOCUMENTDATA is tried first.
             ' ExecuteScalar returns Nothing when it has no row for this document, and then
             ' DOCUMENTDATA2 is read instead.
-            Dim strBlob() As Byte = cmdBlob.ExecuteScalar()
-            If strBlob IsNot Nothing Then
-                strDocumentName = "DOCUMENTDATA"
+            Dim bytProbe() As Byte = cmdBlob.ExecuteScalar()
+            If bytProbe IsNot Nothing Then
+                strBlobTable = "DOCUMENTDATA"
             Else
-                strDocumentName = "DOCUMENTDATA2"
+                strBlobTable = "DOCUMENTDATA2"
             End If
             ' This reads the image from whichever table was chosen above, so a document found in
             ' DOCUMENTDATA is read from that table twice.
-            strSQL = "SELECT DOCUMENTDATA FROM " & strDocumentName & " WHERE DOCUMENTID = '" & SqlSafe(strDocNumber) & "'"
+            strSQL = "SELECT DOCUMENTDATA FROM " & strBlobTable & " WHERE DOCUMENTID = '" & SqlSafe(strDocNumber) & "'"
             cmdBlob.CommandText = strSQL
             Dim bytBlob() As Byte = cmdBlob.ExecuteScalar()
 
@@ -152,9 +147,6 @@ Partial Public Class frmMain
         Dim cmdLegals As New Odbc.OdbcCommand()
         Dim cmdLegalsRead As New Odbc.OdbcCommand()
         Dim cmdInsert As New SqlClient.SqlCommand()
-        Dim daParties As New Odbc.OdbcDataAdapter()
-        Dim drParty As DataRow
-        Dim dt As New DataTable()
         Dim strSQL As String
         Dim drLegal As Odbc.OdbcDataReader
 
@@ -440,27 +432,27 @@ Partial Public Class frmMain
 
                 ' Every text property of the legal below comes from this cleaned result, not from
                 ' the raw columns.
-                Dim rawData As CleanedUpLegal = LegalTextCleaner.Clean(fields)
-                intLegalSort = rawData.Sort
+                Dim cleanLegal As CleanedUpLegal = LegalTextCleaner.Clean(fields)
+                intLegalSort = cleanLegal.Sort
                 ' Unplatted city and subdivision text is resolved by name here, after cleaning
                 ' rather than from the raw column.
-                Dim cityID As Integer = GetCityID(conDest, rawData.CityName)
-                Dim subdivisionID As Integer = GetSubID(conDest, rawData.SubdivisionName)
+                Dim cityID As Integer = GetCityID(conDest, cleanLegal.CityName)
+                Dim subdivisionID As Integer = GetSubID(conDest, cleanLegal.SubdivisionName)
                 UpdateStatus("Converting unplatted legal " & strSortData & " for doc " & strDocNumber, False)
                 Dim legal As New ConversionStorage.Domain.Legal()
                 legal.DocID = intDoc
                 legal.CityID = cityID
                 legal.SubdivisionID = subdivisionID
-                legal.Lot = rawData.Lot
-                legal.Block = rawData.Block
-                legal.Twp = rawData.Twp
-                legal.Rge = rawData.Rge
-                legal.Sec = rawData.Sec
-                legal.Legal = rawData.Legal
-                legal.Notes = rawData.Notes
-                legal.Custom1 = rawData.Custom1
-                legal.Custom2 = rawData.Custom2
-                legal.Custom3 = rawData.Custom3
+                legal.Lot = cleanLegal.Lot
+                legal.Block = cleanLegal.Block
+                legal.Twp = cleanLegal.Twp
+                legal.Rge = cleanLegal.Rge
+                legal.Sec = cleanLegal.Sec
+                legal.Legal = cleanLegal.Legal
+                legal.Notes = cleanLegal.Notes
+                legal.Custom1 = cleanLegal.Custom1
+                legal.Custom2 = cleanLegal.Custom2
+                legal.Custom3 = cleanLegal.Custom3
                 legal.LegalSort = intLegalSort
                 ' Neither legal table is read for survey, abstract, page or compare values, so
                 ' fixed defaults are written.
@@ -598,29 +590,29 @@ Partial Public Class frmMain
                 field.SingleValue = strData
                 fields.Add(field)
 
-                Dim rawData As CleanedUpLegal = LegalTextCleaner.Clean(fields)
-                intLegalSort = rawData.Sort
+                Dim cleanLegal As CleanedUpLegal = LegalTextCleaner.Clean(fields)
+                intLegalSort = cleanLegal.Sort
                 ' Platted rows are resolved with GetCityIDByCode and GetSubIDByCode, unplatted
                 ' rows with GetCityID and GetSubID. The cleaned CityName and SubdivisionName feed
                 ' whichever one is called.
-                Dim cityID As Integer = GetCityIDByCode(conDest, rawData.CityName)
-                Dim subdivisionID As Integer = GetSubIDByCode(conDest, rawData.SubdivisionName)
+                Dim cityID As Integer = GetCityIDByCode(conDest, cleanLegal.CityName)
+                Dim subdivisionID As Integer = GetSubIDByCode(conDest, cleanLegal.SubdivisionName)
                 UpdateStatus("Converting platted legal " & strSortData & " for doc " & strDocNumberData, False)
 
                 Dim legal As New ConversionStorage.Domain.Legal()
                 legal.DocID = intDoc
                 legal.CityID = cityID
                 legal.SubdivisionID = subdivisionID
-                legal.Lot = rawData.Lot
-                legal.Block = rawData.Block
-                legal.Twp = rawData.Twp
-                legal.Rge = rawData.Rge
-                legal.Sec = rawData.Sec
-                legal.Legal = rawData.Legal
-                legal.Notes = rawData.Notes
-                legal.Custom1 = rawData.Custom1
-                legal.Custom2 = rawData.Custom2
-                legal.Custom3 = rawData.Custom3
+                legal.Lot = cleanLegal.Lot
+                legal.Block = cleanLegal.Block
+                legal.Twp = cleanLegal.Twp
+                legal.Rge = cleanLegal.Rge
+                legal.Sec = cleanLegal.Sec
+                legal.Legal = cleanLegal.Legal
+                legal.Notes = cleanLegal.Notes
+                legal.Custom1 = cleanLegal.Custom1
+                legal.Custom2 = cleanLegal.Custom2
+                legal.Custom3 = cleanLegal.Custom3
                 legal.LegalSort = intLegalSort
                 legal.SurveyName = String.Empty
                 legal.AbstractNumber = 0
