@@ -18,13 +18,11 @@ Partial Public Class frmMain
     Public Sub ConvertMarriageLicenses(ByVal conSrc As System.Data.OleDb.OleDbConnection, ByVal conDest As System.Data.SqlClient.SqlConnection)
 
         Dim cmdSrc As New OleDbCommand
-        Dim cmdSrc2 As New OleDbCommand
         Dim cmdDest As New SqlClient.SqlCommand
         Dim daSrc As New OleDb.OleDbDataAdapter
         Dim drSrc As OleDbDataReader
         Dim dtSrc As New DataTable
         Dim sSQL As String = ""
-        Dim iNextDocID As Integer = 0
         Dim iExists As Integer = 0
         Dim dtStoreDate As DateTime
         Dim sDepartmentCode As String = ""
@@ -35,10 +33,9 @@ Partial Public Class frmMain
         Dim sDefaultTime As String = "12:00:00 AM"
         Dim iInstID As Integer = 0
         Dim sDocNumber As String = ""
-        Dim dtSwornOnDate As DateTime
         Dim sDateString As String = ""
 
-        Dim dtNow2 As DateTime
+        Dim dtModifiedDate As DateTime
 
         ' The department is resolved once from the combo box text. Every Document created in this
         ' run gets that DeptID.
@@ -46,7 +43,6 @@ Partial Public Class frmMain
         iDeptID = modConversion.GetDepartmentID(conDest, sDepartmentCode)
 
         cmdSrc.Connection = conSrc
-        cmdSrc2.Connection = conSrc
         cmdDest.Connection = conDest
 
         ' Each license's document is keyed in ConversionKey, so the table is created when a run
@@ -70,21 +66,16 @@ Partial Public Class frmMain
         ' bride and her parents, groom and his parents, witnesses, then the officiant.
         Do While drSrc.Read
 
-            Dim sDateAttached As String = ""
-            Dim lIssuedByID As String = ""
             Dim sBookNumber As String = ""
-            Dim sExisting As String = ""
             Dim sPageNumber As String = ""
             Dim DirtyMarriageLicFields As New List(Of DirtyFieldData)
             Dim iLicenseRecordID As Integer = Val(drSrc.Item("MarriageLicenseID") & "")
-            Dim dfd As DirtyFieldData
             Dim CleanMarriageLic As CleanedUpMarriageLicense
             Dim DirtyMarriagePartyFields As List(Of DirtyFieldData)
 
 
             Dim sSwornOnDateRefined As String
             Dim sSwornOnTimeRefined As String
-            Dim sApplicationDateString As String
             Dim sMarriageDateString As String
             Dim sIssueDateString As String
             Dim sReceivedDateString As String
@@ -125,94 +116,53 @@ Partial Public Class frmMain
             Dim BrideAltMiddleName As String
             Dim BrideFelonyConvictionState As String
             Dim BrideFelonyLocation As String
-            Dim BrideEducationElem As String
-            Dim BrideEducationHigh As String
-            Dim BrideParentDetailsFather As String
-            Dim BrideParentDetailsFatherBorn As String
-            Dim BrideParentDetailsMother As String
-            Dim BrideParentDetailsMotherBorn As String
-            Dim BrideLicenseNumber As String
-            Dim sBrideFolderPath As String
-            Dim sBrideFilePath As String
-            Dim sBrideImgs As String = ""
 
-            Dim sIssuedByCity As String = ""
-            Dim sCreationDate As String = ""
-            Dim iZalberixID As Integer
-            Dim sFileName As String = ""
-            Dim sBrideFirstName As String = ""
-            Dim sBrideMiddleName As String = ""
-            Dim sBrideLastName As String = ""
-            Dim sBrideFullName As String = ""
-            Dim iBirthPOB As Integer = 0
-            Dim sSmallImage As String = ""
-            Dim sBrideFilePathFull As String = ""
-            Dim sBrideFilePathSmall As String = ""
-            Dim iDocId As Integer = 0
-            Dim sPartyName As String = ""
-            Dim iPartyType As Integer = 0
+            Dim iLicenseID As Integer
             Dim iParentPartyID As Integer = 0
-            Dim iRaceID As Integer = 0
-            Dim sSSN As String = ""
-            Dim sDOB As String = ""
-            Dim sPOB As String = ""
-            Dim sCounty As String = ""
-            Dim sFirstName As String = ""
-            Dim sBirthFirstName As String = ""
-            Dim sMiddleName As String = ""
-            Dim sLastName As String = ""
-            Dim iStateID As Integer = 0
-            Dim iRowCount As Integer = 0
-            Dim iEducation As Integer = 0
 
             Dim Bride_s_Father_First_Name As String = ""
             Dim Bride_s_Father_Middle_Name As String = ""
             Dim Bride_s_Father_Last_Name As String = ""
             Dim Bride_s_Father_Name As String = ""
-            Dim Bride_s_Father_Suffix As String = ""
             Dim Bride_s_Father_Pob As String = ""
-            Dim Bride_s_Father_Pob_Concat As Integer = 0
+            Dim Bride_s_Father_Pob_ID As Integer = 0
 
             Dim Bride_s_Mother_First_Name As String = ""
             Dim Bride_s_Mother_Middle_Name As String = ""
             Dim Bride_s_Mother_Surname As String = ""
             Dim Bride_s_Mother_Name As String = ""
-            Dim Bride_s_Mother_Suffix As String = ""
             Dim Bride_s_Mother_Pob As String = ""
-            Dim Bride_s_Mother_Pob_Concat As Integer = 0
+            Dim Bride_s_Mother_Pob_ID As Integer = 0
 
             Dim Groom_s_Father_First_Name As String = ""
             Dim Groom_s_Father_Middle_Name As String = ""
             Dim Groom_s_Father_Last_Name As String = ""
             Dim Groom_s_Father_Name As String = ""
-            Dim Groom_s_Father_Suffix As String = ""
             Dim Groom_s_Father_Pob As String = ""
-            Dim Groom_s_Father_Pob_Concat As Integer = 0
+            Dim Groom_s_Father_Pob_ID As Integer = 0
 
             Dim Groom_s_Mother_First_Name As String = ""
             Dim Groom_s_Mother_Middle_Name As String = ""
             Dim Groom_s_Mother_Surname As String = ""
             Dim Groom_s_Mother_Name As String = ""
-            Dim Groom_s_Mother_Suffix As String = ""
             Dim Groom_s_Mother_Pob As String = ""
-            Dim Groom_s_Mother_Pob_Concat As Integer = 0
+            Dim Groom_s_Mother_Pob_ID As Integer = 0
 
             Dim Witness_1 As String = ""
             Dim Witness_1_City As String = ""
             Dim Witness_1_State As String = ""
-            Dim Witness_1_State_Concat As Integer = 0
+            Dim Witness_1_State_ID As Integer = 0
 
             Dim Witness_2 As String = ""
             Dim Witness_2_City As String = ""
             Dim Witness_2_State As String = ""
-            Dim Witness_2_State_Concat As Integer = 0
+            Dim Witness_2_State_ID As Integer = 0
 
             Dim Officiant As String = ""
             Dim Officiant_First_Name As String = ""
             Dim Officiant_Last_Name As String = ""
             Dim Officiant_Title As String = ""
 
-            Dim iParentPOBConcat As Integer = 0
 
             Dim iBrideApplicantDBId As Integer = 0
             Dim iGroomApplicantDBId As Integer = 0
@@ -220,14 +170,14 @@ Partial Public Class frmMain
             ' The source MarriageLicenseID goes to the cleaner as the DocNumber field. A null id
             ' leaves the field empty.
             sDocNumber = String.Empty
-            Dim BookBride As New DirtyFieldData
-            BookBride.DataType = ConvertedDataType.String
-            BookBride.FieldName = "DocNumber"
+            Dim tempDocNumber As New DirtyFieldData
+            tempDocNumber.DataType = ConvertedDataType.String
+            tempDocNumber.FieldName = "DocNumber"
             If Not IsDBNull(drSrc.Item("MarriageLicenseID")) Then
                 sDocNumber = Trim(drSrc.Item("MarriageLicenseID"))
             End If
-            BookBride.SingleValue = sDocNumber
-            DirtyMarriageLicFields.Add(BookBride)
+            tempDocNumber.SingleValue = sDocNumber
+            DirtyMarriageLicFields.Add(tempDocNumber)
 
             sSwornOnDateRefined = "SwornOnDate"
             sSwornOnTimeRefined = "SwornOnTime"
@@ -240,9 +190,9 @@ Partial Public Class frmMain
             ' time becomes the default midnight string. ToLongTimeString follows the current
             ' culture; under en-US, 14:30 gives "2:30:00 PM".
             If Not IsDBNull(drSrc.Item(sSwornOnTimeRefined)) Then
-                Dim sTime As Date
-                sTime = TimeValue(drSrc.Item(sSwornOnTimeRefined))
-                sSwornOnTime = sTime.ToLongTimeString
+                Dim dtTime As Date
+                dtTime = TimeValue(drSrc.Item(sSwornOnTimeRefined))
+                sSwornOnTime = dtTime.ToLongTimeString
             Else
                 sSwornOnTime = sDefaultTime
             End If
@@ -257,13 +207,13 @@ Partial Public Class frmMain
                 End If
             End If
 
-            Dim Bride_s_Sworn_On_Date As New DirtyFieldData
-            Bride_s_Sworn_On_Date.DataType = ConvertedDataType.Date
-            Bride_s_Sworn_On_Date.FieldName = "RecordedDate"
+            Dim tempRecordedDate As New DirtyFieldData
+            tempRecordedDate.DataType = ConvertedDataType.Date
+            tempRecordedDate.FieldName = "RecordedDate"
             ' RecordedDate is the date and the time joined by one space, e.g. "3/4/1998 2:30:00
             ' PM". With a null SwornOnDate it is a leading space followed by the time.
-            Bride_s_Sworn_On_Date.SingleValue = sSwornOnDate & " " & sSwornOnTime
-            DirtyMarriageLicFields.Add(Bride_s_Sworn_On_Date)
+            tempRecordedDate.SingleValue = sSwornOnDate & " " & sSwornOnTime
+            DirtyMarriageLicFields.Add(tempRecordedDate)
 
             ' ApplicationDate rereads the same column but keeps the raw trimmed text, with no
             ' 1/1/1900 fallback. It then appends the same time string as RecordedDate. The two
@@ -276,11 +226,11 @@ Partial Public Class frmMain
                 End If
             End If
 
-            Dim Bride_s_Sworn_On_Date_ As New DirtyFieldData
-            Bride_s_Sworn_On_Date_.DataType = ConvertedDataType.Date
-            Bride_s_Sworn_On_Date_.FieldName = "ApplicationDate"
-            Bride_s_Sworn_On_Date_.SingleValue = sSwornOnDate & " " & sSwornOnTime
-            DirtyMarriageLicFields.Add(Bride_s_Sworn_On_Date_)
+            Dim tempApplicationDate As New DirtyFieldData
+            tempApplicationDate.DataType = ConvertedDataType.Date
+            tempApplicationDate.FieldName = "ApplicationDate"
+            tempApplicationDate.SingleValue = sSwornOnDate & " " & sSwornOnTime
+            DirtyMarriageLicFields.Add(tempApplicationDate)
 
             sMarriageDateString = "DateOfMarriage"
             sDateString = String.Empty
@@ -466,9 +416,9 @@ Partial Public Class frmMain
             iExists = Val(cmdDest.ExecuteScalar & "")
 
             ' Both timestamps are taken once per license, before cleaning. dtStoreDate becomes
-            ' DateCreated and the Created event time, and dtNow2 becomes DateModified.
+            ' DateCreated and the Created event time, and dtModifiedDate becomes DateModified.
             dtStoreDate = Now.Date + Now.TimeOfDay
-            dtNow2 = Now.Date + Now.TimeOfDay
+            dtModifiedDate = Now.Date + Now.TimeOfDay
 
             UpdateStatus("Converting marriage license " & sDocNumber, False)
 
@@ -477,7 +427,6 @@ Partial Public Class frmMain
             CleanMarriageLic = MarriageLicenseTextCleaner.Clean(DirtyMarriageLicFields)
 
 
-            Dim mLicense As ConversionStorage.Domain.MarriageLicense
             Dim mLicenses As New List(Of ConversionStorage.Domain.MarriageLicense)
 
             ' Only the Document, its ConversionKey row, the two event logs and the book/page index
@@ -496,7 +445,7 @@ Partial Public Class frmMain
                 tempDoc.Notes = String.Empty
                 tempDoc.CreatorID = 1
                 tempDoc.DateCreated = dtStoreDate
-                tempDoc.DateModified = dtNow2
+                tempDoc.DateModified = dtModifiedDate
                 tempDoc.DateReturned = CleanMarriageLic.ReturnedDate
                 tempDoc.DateValidated = Nothing
                 tempDoc.Pages = 1
@@ -571,19 +520,9 @@ Partial Public Class frmMain
 
                 DocumentInstruments.StoreDocumentInstrument(tempDocInst)
 
-                If iInstID = 0 Then
-                End If
 
             End If
 
-            sBookNumber = String.Empty
-            If Not IsDBNull(drSrc.Item("BookNumber")) Then
-                sBookNumber = drSrc.Item("BookNumber") & String.Empty
-            End If
-            sPageNumber = String.Empty
-            If Not IsDBNull(drSrc.Item("PageNumber")) Then
-                sPageNumber = drSrc.Item("PageNumber") & String.Empty
-            End If
 
             Dim tempMarriageLic As ConversionStorage.Domain.MarriageLicense = New ConversionStorage.Domain.MarriageLicense()
             ' The license finds its document by the cleaned license number, not through iExists.
@@ -615,12 +554,12 @@ Partial Public Class frmMain
 
             ConversionStorage.DataController.MarriageLicense.StoreLicenses(mLicenses)
 
-            ' This follows the same IDENT_CURRENT rule as Documents above. iZalberixID becomes the
+            ' This follows the same IDENT_CURRENT rule as Documents above. iLicenseID becomes the
             ' LicenseID of both parties, both witnesses and the officiant row. It has to be read
             ' right after StoreLicenses, before anything else inserts into MarriageLicenses.
             sSQL = "SELECT IDENT_CURRENT('MarriageLicenses')"
             cmdDest.CommandText = sSQL
-            iZalberixID = Val(cmdDest.ExecuteScalar & "")
+            iLicenseID = Val(cmdDest.ExecuteScalar & "")
 
 
             ' A new field list is built for each party, so no bride value reaches the groom's
@@ -994,7 +933,7 @@ Partial Public Class frmMain
             End If
 
             tempMarriagePartyBride = New ConversionStorage.Domain.MarriageParty
-            tempMarriagePartyBride.LicenseID = iZalberixID
+            tempMarriagePartyBride.LicenseID = iLicenseID
             tempMarriagePartyBride.Type = BrideClean.PartyType
             ' The Previous* names take priority. The Alt* names are used only when the previous
             ' value is null or empty.
@@ -1076,7 +1015,7 @@ Partial Public Class frmMain
 
             Bride_s_Father_Name = ""
             Bride_s_Father_Pob = ""
-            Bride_s_Father_Pob_Concat = 0
+            Bride_s_Father_Pob_ID = 0
             If Not IsDBNull(drSrc.Item("BrideFather")) Then
                 Bride_s_Father_Name = Trim(drSrc.Item("BrideFather"))
             End If
@@ -1118,14 +1057,14 @@ Partial Public Class frmMain
             ' GetStateID returns for the trimmed birthplace text.
             If Not IsDBNull(drSrc.Item("BrideFatherBirthPlace")) Then
                 Bride_s_Father_Pob = Trim(drSrc.Item("BrideFatherBirthPlace"))
-                Bride_s_Father_Pob_Concat = modConversion.GetStateID(conDest, Bride_s_Father_Pob)
+                Bride_s_Father_Pob_ID = modConversion.GetStateID(conDest, Bride_s_Father_Pob)
             End If
             ' A parent row is written only when the full name is non-empty. A birthplace on its
             ' own is looked up but never stored.
             If Not String.IsNullOrEmpty(Bride_s_Father_Name) Then
                 ' PartyID here is the MarriageParties id of the bride, not a Parties id. Type 1
                 ' marks the father.
-                sSQL = "INSERT INTO MarriagePartyParents ([PartyID], [FirstName], [MiddleName], [LastName], [FullName], [POB], [Type]) VALUES (" & iBrideApplicantDBId & ", '" & SqlSafe(Bride_s_Father_First_Name) & "', '" & SqlSafe(Bride_s_Father_Middle_Name) & "', '" & SqlSafe(Bride_s_Father_Last_Name) & "', '" & SqlSafe(Bride_s_Father_Name) & "', " & Bride_s_Father_Pob_Concat & ", " & 1 & ")"
+                sSQL = "INSERT INTO MarriagePartyParents ([PartyID], [FirstName], [MiddleName], [LastName], [FullName], [POB], [Type]) VALUES (" & iBrideApplicantDBId & ", '" & SqlSafe(Bride_s_Father_First_Name) & "', '" & SqlSafe(Bride_s_Father_Middle_Name) & "', '" & SqlSafe(Bride_s_Father_Last_Name) & "', '" & SqlSafe(Bride_s_Father_Name) & "', " & Bride_s_Father_Pob_ID & ", 1)"
                 cmdDest.CommandText = sSQL
                 cmdDest.ExecuteNonQuery()
             End If
@@ -1136,7 +1075,7 @@ Partial Public Class frmMain
 
             Bride_s_Mother_Name = ""
             Bride_s_Mother_Pob = ""
-            Bride_s_Mother_Pob_Concat = 0
+            Bride_s_Mother_Pob_ID = 0
             If Not IsDBNull(drSrc.Item("BrideMother")) Then
                 Bride_s_Mother_Name = Trim(drSrc.Item("BrideMother"))
             End If
@@ -1162,12 +1101,12 @@ Partial Public Class frmMain
             End If
             If Not IsDBNull(drSrc.Item("BrideMotherBirthPlace")) Then
                 Bride_s_Mother_Pob = Trim(drSrc.Item("BrideMotherBirthPlace"))
-                Bride_s_Mother_Pob_Concat = modConversion.GetStateID(conDest, Bride_s_Mother_Pob)
+                Bride_s_Mother_Pob_ID = modConversion.GetStateID(conDest, Bride_s_Mother_Pob)
             End If
             If Not String.IsNullOrEmpty(Bride_s_Mother_Name) Then
                 ' The mother's surname goes into the MaidenName column, not LastName. Type 2 marks
                 ' a mother row and Type 1 a father row.
-                sSQL = "INSERT INTO MarriagePartyParents ([PartyID], [FirstName], [MiddleName], [MaidenName], [FullName], [POB], [Type]) VALUES (" & iBrideApplicantDBId & ", '" & SqlSafe(Bride_s_Mother_First_Name) & "', '" & SqlSafe(Bride_s_Mother_Middle_Name) & "', '" & SqlSafe(Bride_s_Mother_Surname) & "', '" & SqlSafe(Bride_s_Mother_Name) & "', " & Bride_s_Mother_Pob_Concat & ", " & 2 & ")"
+                sSQL = "INSERT INTO MarriagePartyParents ([PartyID], [FirstName], [MiddleName], [MaidenName], [FullName], [POB], [Type]) VALUES (" & iBrideApplicantDBId & ", '" & SqlSafe(Bride_s_Mother_First_Name) & "', '" & SqlSafe(Bride_s_Mother_Middle_Name) & "', '" & SqlSafe(Bride_s_Mother_Surname) & "', '" & SqlSafe(Bride_s_Mother_Name) & "', " & Bride_s_Mother_Pob_ID & ", 2)"
                 cmdDest.CommandText = sSQL
                 cmdDest.ExecuteNonQuery()
             End If
@@ -1486,42 +1425,42 @@ Partial Public Class frmMain
 
             GroomClean = MarriagePartyTextCleaner.Clean(DirtyMarriagePartyFields)
 
-            Dim marriageEnReasonID1 As Integer = modConversion.GetEndReasonID(conDest, GroomClean.PreviousEndReason)
-            If marriageEnReasonID1 = 0 Then
+            Dim groomEndReasonID As Integer = modConversion.GetEndReasonID(conDest, GroomClean.PreviousEndReason)
+            If groomEndReasonID = 0 Then
                 sSQL = "INSERT INTO MarriageEndReasons ([Reason], [Active]) VALUES ('" & modConversion.SqlSafe(GroomClean.PreviousEndReason) & "', 1)"
                 cmdDest.CommandText = sSQL
                 cmdDest.ExecuteNonQuery()
 
-                marriageEnReasonID1 = modConversion.GetEndReasonID(conDest, GroomClean.PreviousEndReason)
+                groomEndReasonID = modConversion.GetEndReasonID(conDest, GroomClean.PreviousEndReason)
 
             End If
 
-            Dim raceId1 As Integer = modConversion.GetRaceID(conDest, GroomClean.Race)
-            If raceId1 = 0 Then
+            Dim groomRaceId As Integer = modConversion.GetRaceID(conDest, GroomClean.Race)
+            If groomRaceId = 0 Then
                 sSQL = "INSERT INTO MarriageRaces ([Race], [Active]) VALUES ('" & modConversion.SqlSafe(GroomClean.Race) & "', 1)"
                 cmdDest.CommandText = sSQL
                 cmdDest.ExecuteNonQuery()
 
-                raceId1 = modConversion.GetRaceID(conDest, GroomClean.Race)
+                groomRaceId = modConversion.GetRaceID(conDest, GroomClean.Race)
             End If
 
-            Dim education1 As Integer?
-            Dim college1 As Integer?
+            Dim groomEducation As Integer?
+            Dim groomCollege As Integer?
             If Not IsDBNull(drSrc.Item("GroomEducation <12")) Then
-                education1 = Val(drSrc.Item("GroomEducation <12") & "")
+                groomEducation = Val(drSrc.Item("GroomEducation <12") & "")
             Else
-                education1 = Nothing
+                groomEducation = Nothing
             End If
             If Not IsDBNull(drSrc.Item("GroomEducation >12")) Then
-                college1 = Val(drSrc.Item("GroomEducation >12") & "")
+                groomCollege = Val(drSrc.Item("GroomEducation >12") & "")
             Else
-                college1 = Nothing
+                groomCollege = Nothing
             End If
 
             ' This variable is reused for the groom. MaidenName is set empty here, while the
             ' bride's MaidenName comes from her cleaned birth name.
             tempMarriagePartyBride = New ConversionStorage.Domain.MarriageParty
-            tempMarriagePartyBride.LicenseID = iZalberixID
+            tempMarriagePartyBride.LicenseID = iLicenseID
             tempMarriagePartyBride.Type = GroomClean.PartyType
             tempMarriagePartyBride.LastName = If(String.IsNullOrEmpty(GroomClean.PrevLastName), GroomClean.AltLastName, GroomClean.PrevLastName)
             tempMarriagePartyBride.FirstName = If(String.IsNullOrEmpty(GroomClean.PrevFirstName), GroomClean.AltFirstName, GroomClean.PrevFirstName)
@@ -1532,11 +1471,11 @@ Partial Public Class frmMain
             tempMarriagePartyBride.ResidenceCounty = GroomClean.County
             tempMarriagePartyBride.BirthPlace = GroomClean.BirthPlace
             tempMarriagePartyBride.DOB = GroomClean.DOB
-            tempMarriagePartyBride.RaceID = raceId1
+            tempMarriagePartyBride.RaceID = groomRaceId
             tempMarriagePartyBride.DateEnded = GroomClean.DateEnded
-            tempMarriagePartyBride.EndReasonID = marriageEnReasonID1
-            tempMarriagePartyBride.Education = education1
-            tempMarriagePartyBride.College = college1
+            tempMarriagePartyBride.EndReasonID = groomEndReasonID
+            tempMarriagePartyBride.Education = groomEducation
+            tempMarriagePartyBride.College = groomCollege
             tempMarriagePartyBride.MaidenName = String.Empty
             tempMarriagePartyBride.MaritalStatus = String.Empty
             tempMarriagePartyBride.ProofDescription = String.Empty
@@ -1589,7 +1528,7 @@ Partial Public Class frmMain
 
             Groom_s_Father_Name = ""
             Groom_s_Father_Pob = ""
-            Groom_s_Father_Pob_Concat = 0
+            Groom_s_Father_Pob_ID = 0
             If Not IsDBNull(drSrc.Item("GroomFather")) Then
                 Groom_s_Father_Name = Trim(drSrc.Item("GroomFather"))
             End If
@@ -1623,10 +1562,10 @@ Partial Public Class frmMain
 
             If Not IsDBNull(drSrc.Item("GroomFatherBirthPlace")) Then
                 Groom_s_Father_Pob = Trim(drSrc.Item("GroomFatherBirthPlace"))
-                Groom_s_Father_Pob_Concat = modConversion.GetStateID(conDest, Groom_s_Father_Pob)
+                Groom_s_Father_Pob_ID = modConversion.GetStateID(conDest, Groom_s_Father_Pob)
             End If
             If Not String.IsNullOrEmpty(Groom_s_Father_Name) Then
-                sSQL = "INSERT INTO MarriagePartyParents ([PartyID], [FirstName], [MiddleName], [LastName], [FullName], [POB], [Type]) VALUES (" & iGroomApplicantDBId & ", '" & SqlSafe(Groom_s_Father_First_Name) & "', '" & SqlSafe(Groom_s_Father_Middle_Name) & "', '" & SqlSafe(Groom_s_Father_Last_Name) & "', '" & SqlSafe(Groom_s_Father_Name) & "', " & Groom_s_Father_Pob_Concat & ", " & 1 & ")"
+                sSQL = "INSERT INTO MarriagePartyParents ([PartyID], [FirstName], [MiddleName], [LastName], [FullName], [POB], [Type]) VALUES (" & iGroomApplicantDBId & ", '" & SqlSafe(Groom_s_Father_First_Name) & "', '" & SqlSafe(Groom_s_Father_Middle_Name) & "', '" & SqlSafe(Groom_s_Father_Last_Name) & "', '" & SqlSafe(Groom_s_Father_Name) & "', " & Groom_s_Father_Pob_ID & ", 1)"
                 cmdDest.CommandText = sSQL
                 cmdDest.ExecuteNonQuery()
             End If
@@ -1637,7 +1576,7 @@ Partial Public Class frmMain
 
             Groom_s_Mother_Name = ""
             Groom_s_Mother_Pob = ""
-            Groom_s_Mother_Pob_Concat = 0
+            Groom_s_Mother_Pob_ID = 0
             If Not IsDBNull(drSrc.Item("GroomMother")) Then
                 Groom_s_Mother_Name = Trim(drSrc.Item("GroomMother"))
             End If
@@ -1661,10 +1600,10 @@ Partial Public Class frmMain
             End If
             If Not IsDBNull(drSrc.Item("GroomMotherBirthPlace")) Then
                 Groom_s_Mother_Pob = Trim(drSrc.Item("GroomMotherBirthPlace"))
-                Groom_s_Mother_Pob_Concat = modConversion.GetStateID(conDest, Groom_s_Mother_Pob)
+                Groom_s_Mother_Pob_ID = modConversion.GetStateID(conDest, Groom_s_Mother_Pob)
             End If
             If Not String.IsNullOrEmpty(Groom_s_Mother_Name) Then
-                sSQL = "INSERT INTO MarriagePartyParents ([PartyID], [FirstName], [MiddleName], [MaidenName], [FullName], [POB], [Type]) VALUES (" & iGroomApplicantDBId & ", '" & SqlSafe(Groom_s_Mother_First_Name) & "', '" & SqlSafe(Groom_s_Mother_Middle_Name) & "', '" & SqlSafe(Groom_s_Mother_Surname) & "', '" & SqlSafe(Groom_s_Mother_Name) & "', " & Groom_s_Mother_Pob_Concat & ", " & 2 & ")"
+                sSQL = "INSERT INTO MarriagePartyParents ([PartyID], [FirstName], [MiddleName], [MaidenName], [FullName], [POB], [Type]) VALUES (" & iGroomApplicantDBId & ", '" & SqlSafe(Groom_s_Mother_First_Name) & "', '" & SqlSafe(Groom_s_Mother_Middle_Name) & "', '" & SqlSafe(Groom_s_Mother_Surname) & "', '" & SqlSafe(Groom_s_Mother_Name) & "', " & Groom_s_Mother_Pob_ID & ", 2)"
                 cmdDest.CommandText = sSQL
                 cmdDest.ExecuteNonQuery()
             End If
@@ -1672,11 +1611,11 @@ Partial Public Class frmMain
             Witness_1 = ""
             Witness_1_City = ""
             Witness_1_State = ""
-            Witness_1_State_Concat = 0
+            Witness_1_State_ID = 0
             Witness_2 = ""
             Witness_2_City = ""
             Witness_2_State = ""
-            Witness_2_State_Concat = 0
+            Witness_2_State_ID = 0
             If Not IsDBNull(drSrc.Item("Witness1")) Then
                 Witness_1 = Trim(drSrc.Item("Witness1"))
             End If
@@ -1687,7 +1626,7 @@ Partial Public Class frmMain
                 Witness_1_State = Trim(drSrc.Item("Witness1State"))
                 ' A witness state id is looked up only when the column is non-null; otherwise it
                 ' stays 0.
-                Witness_1_State_Concat = modConversion.GetStateID(conDest, Witness_1_State)
+                Witness_1_State_ID = modConversion.GetStateID(conDest, Witness_1_State)
             End If
             If Not IsDBNull(drSrc.Item("Witness2")) Then
                 Witness_2 = Trim(drSrc.Item("Witness2"))
@@ -1697,19 +1636,19 @@ Partial Public Class frmMain
             End If
             If Not IsDBNull(drSrc.Item("Witness2State")) Then
                 Witness_2_State = Trim(drSrc.Item("Witness2State"))
-                Witness_2_State_Concat = modConversion.GetStateID(conDest, Witness_2_State)
+                Witness_2_State_ID = modConversion.GetStateID(conDest, Witness_2_State)
             End If
 
             ' A witness row is written only when the name is non-empty. A city or state given
             ' without a name is dropped. Both witnesses are stored with Type 1, so their order is
             ' not kept in the type.
             If Not String.IsNullOrEmpty(Witness_1) Then
-                sSQL = "INSERT INTO MarriageWitnesses ([Name], [City], [State], [LicenseID], [Type]) VALUES ('" & SqlSafe(Witness_1) & "', '" & SqlSafe(Witness_1_City) & "', " & Witness_1_State_Concat & ", " & iZalberixID & ", " & 1 & ")"
+                sSQL = "INSERT INTO MarriageWitnesses ([Name], [City], [State], [LicenseID], [Type]) VALUES ('" & SqlSafe(Witness_1) & "', '" & SqlSafe(Witness_1_City) & "', " & Witness_1_State_ID & ", " & iLicenseID & ", 1)"
                 cmdDest.CommandText = sSQL
                 cmdDest.ExecuteNonQuery()
             End If
             If Not String.IsNullOrEmpty(Witness_2) Then
-                sSQL = "INSERT INTO MarriageWitnesses ([Name], [City], [State], [LicenseID], [Type]) VALUES ('" & SqlSafe(Witness_2) & "', '" & SqlSafe(Witness_2_City) & "', " & Witness_2_State_Concat & ", " & iZalberixID & ", " & 1 & ")"
+                sSQL = "INSERT INTO MarriageWitnesses ([Name], [City], [State], [LicenseID], [Type]) VALUES ('" & SqlSafe(Witness_2) & "', '" & SqlSafe(Witness_2_City) & "', " & Witness_2_State_ID & ", " & iLicenseID & ", 1)"
                 cmdDest.CommandText = sSQL
                 cmdDest.ExecuteNonQuery()
             End If
@@ -1738,14 +1677,13 @@ Partial Public Class frmMain
             End If
 
             Dim Witness_3_Full_Name As String = ""
-            Dim Witness_3_City As String = ""
-            Dim Witness_3_Type As Integer = 4
-            Dim sPartyType As String = ""
+            Dim Officiant_Type As Integer = 4
+            Dim sCredentialsRecorded As String = ""
             ' The officiant is stored in MarriageWitnesses with Type 4. Only the full name, the
             ' split name and the title are filled. City, county, street, zip and
             ' CredentialsRecorded get empty strings. A title with no name still creates a row.
             If Not String.IsNullOrEmpty(Witness_3_Full_Name) Or Not String.IsNullOrEmpty(Officiant) Or Not String.IsNullOrEmpty(Officiant_Title) Then
-                sSQL = "INSERT INTO MarriageWitnesses ([LicenseID], [Name], [FirstName], [LastName], [Title], [City], [County], [Street], [Zip], [Type], [CredentialsRecorded]) VALUES (" & iZalberixID & ", '" & SqlSafe(Officiant) & "', '" & SqlSafe(Officiant_First_Name) & "', '" & SqlSafe(Officiant_Last_Name) & "', '" & SqlSafe(Officiant_Title) & "', '" & String.Empty & "', '" & String.Empty & "', '" & String.Empty & "', '" & String.Empty & "', " & Witness_3_Type & ", '" & sPartyType & "')"
+                sSQL = "INSERT INTO MarriageWitnesses ([LicenseID], [Name], [FirstName], [LastName], [Title], [City], [County], [Street], [Zip], [Type], [CredentialsRecorded]) VALUES (" & iLicenseID & ", '" & SqlSafe(Officiant) & "', '" & SqlSafe(Officiant_First_Name) & "', '" & SqlSafe(Officiant_Last_Name) & "', '" & SqlSafe(Officiant_Title) & "', '', '', '', '', " & Officiant_Type & ", '" & sCredentialsRecorded & "')"
                 cmdDest.CommandText = sSQL
                 cmdDest.ExecuteNonQuery()
             End If
@@ -1755,7 +1693,6 @@ Partial Public Class frmMain
         ' belong to the caller.
         drSrc.Close()
         cmdSrc.Dispose()
-        cmdSrc2.Dispose()
         cmdDest.Dispose()
 
     End Sub
