@@ -53,15 +53,11 @@ Module modConversion
     ''' Substring.
     ''' </summary>
     Function FormatDateString(ByVal d As String) As String
-        Dim ds As String
+        Dim y As String = d.Substring(0, 4)
+        Dim m As String = d.Substring(4, 2)
+        Dim dd As String = d.Substring(6, 2)
 
-        Dim y As String = d.Substring(0, 4) & ""
-        Dim m As String = d.Substring(4, 2) & ""
-        Dim dd As String = d.Substring(6, 2) & ""
-
-        ds = m & "/" & dd & "/" & y
-
-        Return ds
+        Return m & "/" & dd & "/" & y
     End Function
 
     Public Function HasKeyTable(ByVal con As SqlConnection) As Boolean
