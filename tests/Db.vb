@@ -7,7 +7,7 @@ Friend Module Db
     ReadOnly Property SourceName As String = If(Environment.GetEnvironmentVariable("TELNOVEL_SOURCE_DB"), "ZalberixSource")
     ReadOnly Property DestName As String = If(Environment.GetEnvironmentVariable("TELNOVEL_DEST_DB"), "ZalberixDest")
 
-    ' The destination rows that the stand-in's schema brings and the jobs look up.
+    ' The destination rows that the stand-in's schema brings and the conversions look up.
     ReadOnly SeedTables As String() = {"Departments", "FeeStructures", "States", "Options", "Users"}
 
     Function Rows(ByVal database As String, ByVal sql As String, ByVal ParamArray values() As Object) As DataTable
