@@ -67,15 +67,7 @@ Partial Public Class frmMain
 
         ' The key table is created only once. Each row maps a new destination DocID to its source
         ' receiving number, which ties converted documents back to the source.
-        If Not HasKeyTable(conDest) Then
-            sqlDesc = "CREATE TABLE ConversionKey ([DocID] int, [DocumentID] varchar(50), [AttachmentID] varchar(50))"
-            sqlComm.CommandText = sqlDesc
-            sqlComm.ExecuteNonQuery()
-
-            sqlDesc = "CREATE INDEX idxID ON ConversionKey (DocID, DocumentID)"
-            sqlComm.CommandText = sqlDesc
-            sqlComm.ExecuteNonQuery()
-        End If
+        CreateKeyTable(conDest)
 
         deptName = cboDepartments.Text
         ' Every document in this run gets the department picked in the combo box.

@@ -67,21 +67,9 @@ Partial Public Class frmMain
         ' over.
         mWarning = False
 
-        'Check to see if the ConversionKey table exists.
-        If Not HasKeyTable(conDest) Then
-            'Create a table to store the doc pro key values.
-            strSQL = _
-                "CREATE TABLE ConversionKey ([DocID] int, [DocumentID] varchar(50), [AttachmentID] varchar(50))"
-            ' The key table is created only when missing, so reruns append to the existing key
-            ' rows instead of replacing them.
-            cmdDest.CommandText = strSQL
-            cmdDest.ExecuteNonQuery()
-
-            'Add an index to the conversionkey table.
-            strSQL = "CREATE INDEX idxID ON ConversionKey (DocID, DocumentID)"
-            cmdDest.CommandText = strSQL
-            cmdDest.ExecuteNonQuery()
-        End If
+        ' The key table, which stores the doc pro key values, is created only when missing, so
+        ' reruns append to the existing key rows instead of replacing them.
+        CreateKeyTable(conDest)
 
         strDepartment = cboDepartments.Text
         ' Every converted document gets this one department, taken from the combo box text when
